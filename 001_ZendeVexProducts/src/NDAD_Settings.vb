@@ -1,0 +1,20 @@
+Public Class NDAD_Settings
+    Private _bWarnTooManyChildren As Boolean
+    Private _tooManyChildrenLimit As Integer
+
+    ''' <summary>
+    ''' Nothing is set here, so the fields keep their defaults, False and 0.
+    ''' </summary>
+    Public Sub New()
+
+    End Sub
+    ReadOnly Property Bob() As Boolean
+        Get
+        End Get
+    End Property
+
+    ReadOnly Property Steve() As Integer
+        Get
+        End Get
+    End Property
+End Class
