@@ -120,7 +120,7 @@ Public Class [App]
     ''' Only one-dimensional shapes, such as connectors, in solution documents can pass; 2-D shapes
     ''' and other documents return False before the parts are read.
     ''' </summary>
-    Private Function _connectionOfInterest(ByVal cnnct As Connect) As Boolean
+    Private Function _connectionOfInterest(ByVal cnnct As Vis.Connect) As Boolean
         Dim shpFrom As Shape = cnnct.FromSheet
         If shpFrom.OneD = 0 Then
             Return False
@@ -178,7 +178,7 @@ Public Class [App]
 
     Private Sub _visApp_ConnectionsAdded(ByVal Connects As Vis.Connects) Handles _visApp.ConnectionsAdded
         Try
-            Dim conn As Connect
+            Dim conn As Vis.Connect
             ' Connects is one-based, and only its first connection is examined.
             conn = Connects(1)
             If [_connectionOfInterest](conn) Then
@@ -192,7 +192,7 @@ Public Class [App]
 
     Private Sub _visApp_ConnectionsDeleted(ByVal Connects As Vis.Connects) Handles _visApp.ConnectionsDeleted
         Try
-            Dim conn As Connect
+            Dim conn As Vis.Connect
             conn = Connects(1)
             If [_connectionOfInterest](conn) Then
                 _solDocs(conn.Document).ConnectionDeleted(conn)

@@ -132,7 +132,7 @@ Public Class ExplorerForm
             uxTreeViewAd.Nodes.Clear()
 
             'Populate the treeview...
-            Dim ndadNode As NodeCreator.NdadNode = NodeCreator.GetNdadNodeWithImmediateChildren(Me._ndadRootDirectoryEntry, False)
+            Dim ndadNode As NdadNode = NodeCreator.GetNdadNodeWithImmediateChildren(Me._ndadRootDirectoryEntry, False)
             ' With no node the tree stays empty; errors are only logged, leaving it empty too.
             If ndadNode Is Nothing Then Exit Sub
 

@@ -31,7 +31,7 @@ Public Class LicenseForm
     End Sub
 
     Private Sub License_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        CenterDialogWithVisio(Me)
+        UtilsVisio.CenterDialogWithVisio(Me)
         ' The strings are set on load, so they replace the designer texts.
         m_setUiStrings()
     End Sub

@@ -108,7 +108,7 @@ Public Class NDAD_Doc
                 _ndVisDoc.LayoutChildren(nodeID)
 
             Case MyResources.Commands.LayoutSel
-                _ndVisDoc.LayoutChildren(nodeID)
+                _ndVisDoc.LayoutSelection()
 
             Case MyResources.Commands.LayoutPage
                 _ndVisDoc.LayoutPage()

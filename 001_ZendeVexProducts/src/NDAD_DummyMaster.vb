@@ -49,4 +49,39 @@ Public Class NDAD_DummyMaster
 		0.8021, 0.375, 0.8021}
 
 #End Region
+
+	''' <summary>
+	''' Adds a master of that name to the drawing, outlined from the table that fits the name and
+	''' sized half an inch, or 12 mm in a metric drawing, and sets it up as a NetDoc AD shape.
+	''' </summary>
+	Public Shared Function MakeDummyMaster(ByVal masterName As String, ByVal visDoc As Visio.Document, ByVal bMetric As Boolean) As Visio.Master
+		Dim outline() As Double
+		Select Case masterName
+			Case NDADMasterNames.Computer : outline = _outlineComputer
+			Case NDADMasterNames.Container : outline = _outlineContainer
+			Case NDADMasterNames.Domain : outline = _outlineDomain
+			Case NDADMasterNames.User : outline = _outlineUser
+			Case NDADMasterNames.Group : outline = _outlineGroup
+			Case Else : outline = _outlineOther
+		End Select
+
+		' Internal units are inches.
+		Dim size As Double = 0.5
+		If bMetric Then size = 12 / 25.4
+
+		Dim xy(outline.Length - 1) As Double
+		For i As Integer = 0 To outline.Length - 1
+			xy(i) = outline(i) * size
+		Next
+
+		Dim mst As Visio.Master = visDoc.Masters.Add
+		mst.Name = masterName
+		mst.NameU = masterName
+		Dim mstCopy As Visio.Master = mst.Open
+		mstCopy.DrawPolyline(xy, 0)
+		mstCopy.Close()
+
+		UtilsBuildShape.NewMasterSetup(mst)
+		Return mst
+	End Function
 End Class

@@ -415,13 +415,13 @@ Public Class NodeCreator
         If rde Is Nothing Then
             If App.NdadLicense.IsDemoMode Then
                 If String.Compare(domainName, App.DomainName, True) = 0 Then
-                    rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.App.DefaultUserName)
+                    rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.Products.App.DefaultUserName)
                 End If
             ElseIf App.NdadLicense.IsMultiDomain Then
-                rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.App.DefaultUserName)
+                rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.Products.App.DefaultUserName)
             Else
                 If String.Compare(domainName, App.NdadLicense.LicensedDomainName, True) = 0 Then
-                    rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.App.DefaultUserName)
+                    rde = LoginPopup.GetRootNdadDirectoryEntry(domainName, ZendeVex.Products.App.DefaultUserName)
                 End If
             End If
         End If

@@ -62,7 +62,7 @@ Public Class UtilsBuildShape
 
             ' Double-click queues Expand when the state is 0, Collapse when it is 1, and nothing
             ' when it is 2. Single quotes become double quotes so the string needs no escaping.
-            Dim eventChoose As String = "IF(User.NDAD_ExpansionState=0,QUEUEMARKEREVENT('ZendeVex.NetDocAD.Expand'),IF(User.NDAD_ExpansionState=1,QUEUEMARKEREVENT('ZendeVex.NetDocAD.Collapse'),0))"
+            Dim eventChoose As String = "IF(User.NDAD_ExpansionState=0,QUEUEMARKEREVENT('ZendeVex.Products.NetDocAD.Expand'),IF(User.NDAD_ExpansionState=1,QUEUEMARKEREVENT('ZendeVex.Products.NetDocAD.Collapse'),0))"
             shp.Cells("EventDblClick").FormulaU = eventChoose.Replace("'", Chr(34))
 
             aMaster.Close()

@@ -63,10 +63,10 @@ Public Class UtilsDomain
     End Function
 
     <DllImport("Netapi32.dll", EntryPoint:="DsGetDcNameA", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Public Shared Function DsGetDcName(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef ComputerName As String, _
-                                       <MarshalAs(UnmanagedType.VBByRefStr)> ByRef DomainName As String, _
+    Public Shared Function DsGetDcName(ByVal ComputerName As String, _
+                                       ByVal DomainName As String, _
                                        ByVal DomainGuid As IntPtr, _
-                                       <MarshalAs(UnmanagedType.VBByRefStr)> ByRef SiteName As String, _
+                                       ByVal SiteName As String, _
                                        ByVal Flags As Integer, _
                                        ByRef pDOMAIN_CONTROLLER_INFO As IntPtr) As Integer
     End Function

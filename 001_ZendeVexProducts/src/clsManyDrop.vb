@@ -335,6 +335,37 @@ Public Class VisManyDropper
             Return vmdiReturn
         End Function
 
+        ''' <summary>
+        ''' Drops every item's master in one DropMany in a row below the top shape, gives each item
+        ''' its shape ID, writes all the items' formulas (the top item's too) in one SetFormulas,
+        ''' sets the texts and joins each parent to its children with connectors.
+        ''' </summary>
+        Public Sub ExpandTree(ByRef vmdiTop As VisManyDropItem)
+            _idTopShape = vmdiTop.ShapeId
+            If _dropItems.Count > 0 Then
+                Dim visShpTop As Visio.Shape = _visPage.Shapes.ItemFromID(_idTopShape)
+                Dim x As Double = visShpTop.Cells("PinX").ResultIU
+                Dim y As Double = visShpTop.Cells("PinY").ResultIU - 1
+                _mastersToDrop = Array.CreateInstance(GetType(Object), _dropItems.Count)
+                _xyArray = Array.CreateInstance(GetType(Double), _dropItems.Count * 2)
+                For i As Integer = 0 To _dropItems.Count - 1
+                    _mastersToDrop.SetValue(DirectCast(_dropItems(i), VisManyDropItem).Master.Index, i)
+                    _xyArray.SetValue(x + i, i * 2)
+                    _xyArray.SetValue(y, i * 2 + 1)
+                Next
+                _visPage.DropMany(_mastersToDrop, _xyArray, _shapeIDArray)
+                _setShapeIds()
+            End If
+
+            _addItemFormulas(vmdiTop)
+            _addAllFormulas()
+            _setFormulas()
+
+            If vmdiTop.Text <> String.Empty Then _visPage.Shapes.ItemFromID(vmdiTop.ShapeId).Text = vmdiTop.Text
+            _setText()
+            _dropConnectors(vmdiTop)
+        End Sub
+
     #End Region
 
     #Region "Private Methods"
@@ -397,6 +428,29 @@ Public Class VisManyDropper
 				fSrc.ShapeId = vdmi.ShapeId
 				_formulas.Add(fSrc)
 			Next
+		End Sub
+
+		''' <summary>
+		''' Writes the collected formulas in one SetFormulas: four shorts a cell (shape ID, section,
+		''' row, cell). Cells the master lacks are left out.
+		''' </summary>
+		Private Sub _setFormulas()
+			If _formulas Is Nothing Then Exit Sub
+			Dim srcs As New ArrayList
+			For Each fSrc As FormulaSrc In _formulas
+				If fSrc.Cell.NameU IsNot Nothing Then srcs.Add(fSrc)
+			Next
+			Dim sidSrc As Array = Array.CreateInstance(GetType(Short), srcs.Count * 4)
+			Dim formulaArray As Array = Array.CreateInstance(GetType(Object), srcs.Count)
+			For i As Integer = 0 To srcs.Count - 1
+				Dim fSrc As FormulaSrc = DirectCast(srcs(i), FormulaSrc)
+				sidSrc.SetValue(fSrc.ShapeId, i * 4)
+				sidSrc.SetValue(fSrc.Cell.S, i * 4 + 1)
+				sidSrc.SetValue(fSrc.Cell.R, i * 4 + 2)
+				sidSrc.SetValue(fSrc.Cell.C, i * 4 + 3)
+				formulaArray.SetValue(fSrc.Formula, i)
+			Next
+			_visPage.SetFormulas(sidSrc, formulaArray, 0)
 		End Sub
 
 		Private Sub _setShapeIds()
