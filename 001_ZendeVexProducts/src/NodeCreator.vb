@@ -14,12 +14,13 @@ Public Class NodeCreator
 
     ''' <summary>
     ''' Goes through m_getRootDir, so an uncached domain may open a login prompt; returns
-    ''' Nothing when no root entry can be had.
+    ''' Nothing when no root entry can be had or the entry is gone from the directory.
     ''' </summary>
     Public Shared Function GetNdadNode(ByVal domainName As String, ByVal adPath As String, ByVal getProperties As Boolean) As NdadNode
 
         Dim rde As NdadDirectoryEntry = m_getRootDir(domainName)
         If rde Is Nothing Then Return Nothing
+        If Not UtilsAD.DirectoryExists(adPath) Then Return Nothing
 
         Dim de As DirectoryEntry = rde.DirectoryEntry
         ' Each call binds a fresh entry for adPath with the root login's user name, stored
@@ -132,12 +133,13 @@ Public Class NodeCreator
     ''' <summary>
     ''' Loads one level of children without properties, asks when there are more than 25, and
     ''' reads their properties only if the user agrees. An uncached domain may open a login
-    ''' prompt.
+    ''' prompt. Returns Nothing when the entry is gone from the directory.
     ''' </summary>
     Public Shared Function GetNdadNodeWithImmediateChildren2(ByVal domainName As String, ByVal adPath As String, ByVal getProperties As Boolean) As NdadNode
 
         Dim rde As NdadDirectoryEntry = m_getRootDir(domainName)
         If rde Is Nothing Then Return Nothing
+        If Not UtilsAD.DirectoryExists(adPath) Then Return Nothing
 
         Dim deRoot As DirectoryEntry = rde.DirectoryEntry
         Dim newDe As New DirectoryEntry(adPath, deRoot.Username, CredentialStorage.getPassword, deRoot.AuthenticationType)

@@ -1,6 +1,6 @@
 ' Stand-in for Visio 2003: its plain application window. It draws no shapes (that is Visio's
 ' renderer); it lists the active page's shapes, takes dragged masters, runs the menus, the shapes'
-' actions and double-clicks, and deletes the selection with the Delete key.
+' actions and double-clicks, and deletes the selection with Edit > Delete (the Delete key).
 Imports System.Windows.Forms
 
 Namespace Microsoft.Office.Interop.Visio
@@ -8,7 +8,7 @@ Namespace Microsoft.Office.Interop.Visio
     Friend Class AppWindowForm
         Inherits Form
 
-        Private Const DeleteScope As Integer = 1023
+        Private Const DeleteCommand As Short = 1023
         Private ReadOnly _app As Application
         Private ReadOnly _menuBar As New MenuStrip
         Private ReadOnly _list As New ListView
@@ -19,6 +19,9 @@ Namespace Microsoft.Office.Interop.Visio
             _app = app
             Text = "Microsoft Visio (stand-in)"
             Size = New Drawing.Size(900, 600)
+            ' Beside the add-in's windows, which open at the screen's left.
+            StartPosition = FormStartPosition.Manual
+            Location = New Drawing.Point(320, 0)
             _list.Dock = DockStyle.Fill
             _list.View = View.Details
             _list.FullRowSelect = True
@@ -42,7 +45,6 @@ Namespace Microsoft.Office.Interop.Visio
             AddHandler _list.DragDrop, AddressOf _dragDrop
             AddHandler _list.MouseUp, AddressOf _mouseUp
             AddHandler _list.DoubleClick, AddressOf _doubleClick
-            AddHandler _list.KeyDown, AddressOf _keyDown
             _refresh()
         End Sub
 
@@ -68,7 +70,6 @@ Namespace Microsoft.Office.Interop.Visio
             Try
                 _buildMenus()
                 _list.Items.Clear()
-                _props.Items.Clear()
                 If _window Is Nothing Then Exit Sub
                 Text = _window.Document.Name & " - Microsoft Visio (stand-in)"
                 Dim selected As New List(Of Shape)
@@ -82,17 +83,21 @@ Namespace Microsoft.Office.Interop.Visio
                     item.Selected = selected.Contains(shp)
                     _list.Items.Add(item)
                 Next
-                Dim propsWin As Window = _window.Windows.ItemFromID(1658)
-                _props.Visible = propsWin.Visible
-                If selected.Count > 0 Then
-                    For Each rowName As String In selected(0).RowNames(VisSectionIndices.visSectionProp)
-                        If _cell(selected(0), "Prop." & rowName & ".Invisible") = "1" Then Continue For
-                        _props.Items.Add(New ListViewItem(New String() {_cell(selected(0), "Prop." & rowName & ".Label"), _cell(selected(0), "Prop." & rowName)}))
-                    Next
-                End If
+                _showProps(selected)
             Finally
                 _refreshing = False
             End Try
+        End Sub
+
+        ''' <summary>The Custom Properties window: the visible Prop rows of the first selected shape.</summary>
+        Private Sub _showProps(ByVal selected As List(Of Shape))
+            _props.Items.Clear()
+            _props.Visible = _window.Windows.ItemFromID(1658).Visible
+            If selected.Count = 0 Then Exit Sub
+            For Each rowName As String In selected(0).RowNames(VisSectionIndices.visSectionProp)
+                If _cell(selected(0), "Prop." & rowName & ".Invisible") = "1" Then Continue For
+                _props.Items.Add(New ListViewItem(New String() {_cell(selected(0), "Prop." & rowName & ".Label"), _cell(selected(0), "Prop." & rowName)}))
+            Next
         End Sub
 
         Private Shared Function _cell(ByVal shp As Shape, ByVal name As String) As String
@@ -114,6 +119,10 @@ Namespace Microsoft.Office.Interop.Visio
                     top.DropDownItems.Add("&Open...", Nothing, AddressOf _open)
                     top.DropDownItems.Add("&Close", Nothing, Sub() If _window IsNot Nothing Then _window.Document.Close())
                     top.DropDownItems.Add("E&xit", Nothing, Sub() Close())
+                ElseIf m.Caption = "&Edit" Then
+                    Dim delete As New ToolStripMenuItem("&Delete", Nothing, AddressOf _delete)
+                    delete.ShortcutKeys = Keys.Delete
+                    top.DropDownItems.Add(delete)
                 End If
                 For j As Integer = 0 To m.MenuItems.Count - 1
                     Dim mi As MenuItem = m.MenuItems(j)
@@ -136,10 +145,20 @@ Namespace Microsoft.Office.Interop.Visio
 
         Private Sub _selectionChanged(ByVal sender As Object, ByVal e As EventArgs)
             If _refreshing OrElse _window Is Nothing Then Exit Sub
-            _window.DeselectAll()
+            Dim selected As New List(Of Shape)
             For Each item As ListViewItem In _list.SelectedItems
-                _window.Select(CType(item.Tag, Shape), VisSelectArgs.visSelect)
+                selected.Add(CType(item.Tag, Shape))
             Next
+            _refreshing = True
+            Try
+                _window.DeselectAll()
+                For Each shp As Shape In selected
+                    _window.Select(shp, VisSelectArgs.visSelect)
+                Next
+            Finally
+                _refreshing = False
+            End Try
+            _showProps(selected)
         End Sub
 
         Private Sub _dragEnter(ByVal sender As Object, ByVal e As DragEventArgs)
@@ -184,19 +203,9 @@ Namespace Microsoft.Office.Interop.Visio
             _app.Run(Sub() shp.Cells("EventDblClick").Trigger())
         End Sub
 
-        ''' <summary>The Delete key deletes the selection, as Visio's Delete command (scope 1023).</summary>
-        Private Sub _keyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-            If e.KeyCode <> Keys.Delete OrElse _window Is Nothing Then Exit Sub
-            Dim sel As Selection = _window.Selection
-            If sel.Count = 0 Then Exit Sub
-            _app.Run(Sub()
-                         _app.CurrentScope = DeleteScope
-                         Try
-                             sel.Delete()
-                         Finally
-                             _app.CurrentScope = 0
-                         End Try
-                     End Sub)
+        ''' <summary>Edit > Delete (the Delete key): Visio's Delete command on the selection.</summary>
+        Private Sub _delete(ByVal sender As Object, ByVal e As EventArgs)
+            If _window IsNot Nothing AndAlso _window.Selection.Count > 0 Then _app.DoCmd(DeleteCommand)
         End Sub
     End Class
 End Namespace

@@ -98,6 +98,26 @@ Namespace Microsoft.Office.Interop.Visio
                 Fire(Sub() RaiseEvent MarkerEvent(Me, _markerSeq, ContextString))
         End Sub
 
+        ''' <summary>
+        ''' Runs a Visio command: 1023 (Delete) deletes the active window's selection within that
+        ''' command's scope, 1312 shows the Custom Properties window.
+        ''' </summary>
+        Public Sub DoCmd(ByVal CommandID As Short)
+            Select Case CommandID
+                Case 1023
+                    Run(Sub()
+                            CurrentScope = CommandID
+                            Try
+                                _activeWindow.Selection.Delete()
+                            Finally
+                                CurrentScope = 0
+                            End Try
+                        End Sub)
+                Case 1312
+                    _activeWindow.Windows.ItemFromID(1658).Visible = True
+            End Select
+        End Sub
+
         ''' <summary>Shows the application window until it is closed, then quits.</summary>
         Public Sub Run()
             System.Windows.Forms.Application.Run(New AppWindowForm(Me))
@@ -400,6 +420,7 @@ Namespace Microsoft.Office.Interop.Visio
             Set(ByVal value As Boolean)
                 Dim opening As Boolean = value AndAlso Not _visible
                 _visible = value
+                _showContent()
                 If opening Then _app.Windows.Open(Me)
                 _app.OnChanged()
             End Set
@@ -446,8 +467,17 @@ Namespace Microsoft.Office.Interop.Visio
             RaiseEvent BeforeWindowClosed(Me)
             _app.Fire(Sub() _app.Windows.OnClosing(Me))
             _visible = False
+            _showContent()
             If ParentWindow IsNot Nothing AndAlso ID <> 1658 Then ParentWindow.Windows.List.Remove(Me)
             _app.OnChanged()
+        End Sub
+
+        ''' <summary>An add-on's anchor bar shows the form put in it, the one of the bar's caption.</summary>
+        Private Sub _showContent()
+            If _type <> VisWinTypes.visAnchorBarAddon Then Exit Sub
+            For Each f As System.Windows.Forms.Form In New ArrayList(System.Windows.Forms.Application.OpenForms)
+                If f.Text = Caption Then f.Visible = _visible
+            Next
         End Sub
 
         Public Sub GetWindowRect(ByRef pnLeft As Integer, ByRef pnTop As Integer, ByRef pnWidth As Integer, ByRef pnHeight As Integer)

@@ -1,6 +1,6 @@
 ' Stand-in for Visio 2003: evaluates ShapeSheet formulas as far as the add-in uses them: numbers,
-' strings, &, + - * /, comparisons, cell references (also Sheet.N!Cell), GUARD, IF, ID, TRIM and
-' QUEUEMARKEREVENT. Any other function gives 0.
+' strings, &, + - * /, comparisons, cell references (also Sheet.N!Cell), GUARD, IF, ID, INDEX,
+' STRSAME, TRIM, DOCMD and QUEUEMARKEREVENT. Any other function gives 0.
 Imports System.Globalization
 
 Namespace Microsoft.Office.Interop.Visio
@@ -211,11 +211,23 @@ Namespace Microsoft.Office.Interop.Visio
                     Return If(cond <> 0, yes, no)
                 Case "GUARD"
                     Return _args(run)(0)
+                Case "INDEX"
+                    Dim args As List(Of Object) = _args(run)
+                    Dim items As String() = ToText(args(1)).Split(New String() {If(args.Count > 2, ToText(args(2)), ";")}, StringSplitOptions.None)
+                    Dim i As Integer = CInt(ToNumber(args(0)))
+                    Return If(i >= 0 AndAlso i < items.Length, items(i), "")
+                Case "STRSAME"
+                    Dim args As List(Of Object) = _args(run)
+                    Return If(String.Compare(ToText(args(0)), ToText(args(1)), args.Count > 2 AndAlso ToNumber(args(2)) <> 0) = 0, 1.0, 0.0)
                 Case "TRIM"
                     Return ToText(_args(run)(0)).Trim()
                 Case "ID"
                     _args(run)
                     Return CDbl(_shape.ID)
+                Case "DOCMD"
+                    Dim command As Double = ToNumber(_args(run)(0))
+                    If run AndAlso _act Then _shape.Application.DoCmd(CShort(command))
+                    Return 0.0
                 Case "QUEUEMARKEREVENT"
                     Dim marker As String = ToText(_args(run)(0))
                     If run AndAlso _act Then _shape.Application.QueueMarkerEvent(marker)

@@ -378,7 +378,7 @@ Namespace Microsoft.Office.Interop.Visio
         End Property
 
         ''' <summary>Evaluates the formula with its actions, as a click or double-click runs it.</summary>
-        Friend Sub Trigger()
+        Public Sub Trigger()
             FormulaEngine.Evaluate(_shape, RawFormula, True)
         End Sub
 
