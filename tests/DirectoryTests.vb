@@ -64,6 +64,7 @@ End Class
 Public Class LoginPopupTests
     <Fact>
     Public Sub LoginPopupAsksForThePasswordAndGivesTheRoot()
+        OpenDrawing(StartVisio())
         Dim rde As NdadDirectoryEntry = Nothing
         Dim asked As Boolean = Answer(Of LoginPopup)(
             Sub(popup)

@@ -23,6 +23,7 @@ Namespace System.DirectoryServices
     ''' Guid, properties or children binds with its user name and password and reads the entry.
     ''' </summary>
     Public Class DirectoryEntry
+        Private Shared ReadOnly _connections As New Dictionary(Of String, LdapConnection)
         Private _attributes As Dictionary(Of String, List(Of Object))
         Private _dn As String
 
@@ -98,18 +99,9 @@ Namespace System.DirectoryServices
             Get
                 _ensure()
                 Dim list As New List(Of DirectoryEntry)
-                Dim conn As LdapConnection = _connect()
-                Try
-                    Dim results As LdapSearchResults = conn.Search(_dn, LdapConnection.SCOPE_ONE, "(objectClass=*)", Nothing, False)
-                    While results.hasMore()
-                        Try
-                            list.Add(New DirectoryEntry(_server, results.next(), Me))
-                        Catch ex As LdapReferralException
-                        End Try
-                    End While
-                Finally
-                    conn.Disconnect()
-                End Try
+                For Each entry As LdapEntry In _search(_dn, LdapConnection.SCOPE_ONE)
+                    list.Add(New DirectoryEntry(_server, entry, Me))
+                Next
                 Return list
             End Get
         End Property
@@ -130,6 +122,40 @@ Namespace System.DirectoryServices
             If _attributes Is Nothing Then _load(_read())
         End Sub
 
+        Private Function _read() As LdapEntry
+            Dim dn As String = Path.Substring(Path.IndexOf("//") + 2)
+            dn = If(dn.Contains("/"), dn.Substring(dn.IndexOf("/") + 1), "")
+            If String.Compare(dn, "RootDSE", True) = 0 Then dn = ""
+            Return _search(dn, LdapConnection.SCOPE_BASE)(0)
+        End Function
+
+        ''' <summary>
+        ''' Searches over a connection kept open for this server and login, as ADSI keeps them:
+        ''' closing one makes Novell abort its reader thread, which Mono does not survive. A
+        ''' connection that the server has closed is opened again once.
+        ''' </summary>
+        Private Function _search(ByVal base As String, ByVal scope As Integer) As List(Of LdapEntry)
+            Dim key As String = _server & "|" & Username & "|" & Password
+            For attempt As Integer = 1 To 2
+                If Not _connections.ContainsKey(key) OrElse Not _connections(key).Connected Then _connections(key) = _connect()
+                Dim conn As LdapConnection = _connections(key)
+                Try
+                    Dim list As New List(Of LdapEntry)
+                    Dim results As LdapSearchResults = conn.Search(base, scope, "(objectClass=*)", Nothing, False)
+                    While results.hasMore()
+                        Try
+                            list.Add(results.next())
+                        Catch ex As LdapReferralException
+                        End Try
+                    End While
+                    Return list
+                Catch ex As LdapException When attempt = 1 AndAlso Not conn.Connected
+                    _connections.Remove(key)
+                End Try
+            Next
+            Return Nothing
+        End Function
+
         Private Function _connect() As LdapConnection
             Dim server As String = _server
             Dim port As Integer = 389
@@ -139,21 +165,13 @@ Namespace System.DirectoryServices
             End If
             Dim conn As New LdapConnection()
             conn.Connect(server, port)
-            If Not String.IsNullOrEmpty(Username) Then conn.Bind(LdapConnection.Ldap_V3, Username, Password)
-            Return conn
-        End Function
-
-        Private Function _read() As LdapEntry
-            Dim dn As String = Path.Substring(Path.IndexOf("//") + 2)
-            dn = If(dn.Contains("/"), dn.Substring(dn.IndexOf("/") + 1), "")
-            If String.Compare(dn, "RootDSE", True) = 0 Then dn = ""
-            Dim conn As LdapConnection = _connect()
             Try
-                Dim results As LdapSearchResults = conn.Search(dn, LdapConnection.SCOPE_BASE, "(objectClass=*)", Nothing, False)
-                Return results.next()
-            Finally
-                conn.Disconnect()
+                If Not String.IsNullOrEmpty(Username) Then conn.Bind(LdapConnection.Ldap_V3, Username, Password)
+            Catch ex As LdapException
+                ' As on Windows, a failed bind says why, in the server's words.
+                Throw New Runtime.InteropServices.COMException(ex.Message & ": " & ex.LdapErrorMessage)
             End Try
+            Return conn
         End Function
 
         Private Sub _load(ByVal entry As LdapEntry)
