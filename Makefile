@@ -4,7 +4,8 @@
 export USERDOMAIN ?= EXAMPLE
 export LOGONSERVER ?= \\localhost
 export MONO_IOMAP = all
-XUNIT = $(HOME)/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+PACKAGES = $(shell dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+XUNIT = $(PACKAGES)xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 
 .PHONY: all test start
 all:

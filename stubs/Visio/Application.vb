@@ -195,28 +195,22 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Documents
-        Implements IEnumerable
+        Inherits VisioCollection(Of Document)
 
         Public Event BeforeDocumentClose(ByVal doc As Document)
         Public Event DocumentCreated(ByVal doc As Document)
         Public Event DocumentOpened(ByVal doc As Document)
 
         Private ReadOnly _app As Application
-        Friend ReadOnly List As New List(Of Document)
 
         Friend Sub New(ByVal app As Application)
+            MyBase.New(New List(Of Document))
             _app = app
         End Sub
 
         Public ReadOnly Property Application As Application
             Get
                 Return _app
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
             End Get
         End Property
 
@@ -262,15 +256,11 @@ Namespace Microsoft.Office.Interop.Visio
         Friend Sub OnClosing(ByVal doc As Document)
             RaiseEvent BeforeDocumentClose(doc)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New List(Of Document)(List).GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>The application's windows, or the child windows (anchor bars) of one window.</summary>
     Public Class Windows
-        Implements IEnumerable
+        Inherits VisioCollection(Of Window)
 
         Public Event BeforeWindowClosed(ByVal Window As Window)
         Public Event WindowActivated(ByVal Window As Window)
@@ -278,24 +268,12 @@ Namespace Microsoft.Office.Interop.Visio
 
         Private ReadOnly _app As Application
         Private ReadOnly _parent As Window
-        Friend ReadOnly List As New List(Of Window)
 
         Friend Sub New(ByVal app As Application, ByVal parent As Window)
+            MyBase.New(New List(Of Window))
             _app = app
             _parent = parent
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Window
-            Get
-                Return List(index - 1)
-            End Get
-        End Property
 
         Public Function ItemFromID(ByVal nID As Integer) As Window
             For Each w As Window In List
@@ -330,10 +308,6 @@ Namespace Microsoft.Office.Interop.Visio
             RaiseEvent BeforeWindowClosed(win)
             If _parent Is Nothing AndAlso win.ParentWindow Is Nothing Then List.Remove(win)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New List(Of Window)(List).GetEnumerator()
-        End Function
     End Class
 
     Public Class Window

@@ -148,36 +148,20 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Pages
-        Implements IEnumerable
+        Inherits VisioCollection(Of Page)
 
         Private ReadOnly _doc As Document
-        Private ReadOnly _list As New List(Of Page)
 
         Friend Sub New(ByVal doc As Document)
+            MyBase.New(New List(Of Page))
             _doc = doc
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Page
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
         Public Function Add() As Page
-            Dim pg As New Page(_doc, "Page-" & (_list.Count + 1).ToString)
-            _list.Add(pg)
+            Dim pg As New Page(_doc, "Page-" & (List.Count + 1).ToString)
+            List.Add(pg)
             _doc.OnPageAdded(pg)
             Return pg
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
         End Function
     End Class
 
@@ -343,43 +327,27 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Masters
-        Implements IEnumerable
+        Inherits VisioCollection(Of Master)
 
         Private ReadOnly _doc As Document
-        Private ReadOnly _list As New List(Of Master)
 
         Friend Sub New(ByVal doc As Document)
+            MyBase.New(New List(Of Master))
             _doc = doc
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Master
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
         Public Function ItemU(ByVal NameUIDOrIndex As String) As Master
-            For Each m As Master In _list
+            For Each m As Master In List
                 If String.Compare(m.NameU, NameUIDOrIndex, True) = 0 Then Return m
             Next
             Throw New ArgumentException("Object name not found.")
         End Function
 
         Public Function Add() As Master
-            Dim m As New Master(_doc, "Master." & (_list.Count + 1).ToString)
-            _list.Add(m)
-            m.Index = _list.Count
+            Dim m As New Master(_doc, "Master." & (List.Count + 1).ToString)
+            List.Add(m)
+            m.Index = List.Count
             Return m
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
         End Function
     End Class
 

@@ -425,35 +425,17 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Shapes
-        Implements IEnumerable
-
-        Private ReadOnly _list As List(Of Shape)
+        Inherits VisioCollection(Of Shape)
 
         Friend Sub New(ByVal list As List(Of Shape))
-            _list = list
+            MyBase.New(list)
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Shape
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
         Public Function ItemFromID(ByVal nID As Integer) As Shape
-            For Each shp As Shape In _list
+            For Each shp As Shape In List
                 If shp.ID = nID Then Return shp
             Next
             Throw New ArgumentException("Invalid sheet identifier.")
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New List(Of Shape)(_list).GetEnumerator()
         End Function
     End Class
 
@@ -591,28 +573,10 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Connects
-        Implements IEnumerable
-
-        Private ReadOnly _list As List(Of Connect)
+        Inherits VisioCollection(Of Connect)
 
         Friend Sub New(ByVal list As List(Of Connect))
-            _list = New List(Of Connect)(list)
+            MyBase.New(New List(Of Connect)(list))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Connect
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
-        End Function
     End Class
 End Namespace
