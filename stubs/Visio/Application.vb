@@ -94,8 +94,8 @@ Namespace Microsoft.Office.Interop.Visio
         End Property
 
         Public Sub QueueMarkerEvent(ByVal ContextString As String)
-                _markerSeq += 1
-                Fire(Sub() RaiseEvent MarkerEvent(Me, _markerSeq, ContextString))
+            _markerSeq += 1
+            Fire(Sub() RaiseEvent MarkerEvent(Me, _markerSeq, ContextString))
         End Sub
 
         ''' <summary>

@@ -6,6 +6,10 @@ Imports System.Globalization
 Namespace Microsoft.Office.Interop.Visio
 
     Friend Class FormulaEngine
+        ''' <summary>Units a number may carry, in inches; "in." is tried before "in".</summary>
+        Private Shared ReadOnly _units As Tuple(Of String, Double)() = {
+            Tuple.Create("pt", 1 / 72), Tuple.Create("mm", 1 / 25.4), Tuple.Create("cm", 1 / 2.54),
+            Tuple.Create("in.", 1.0), Tuple.Create("in", 1.0)}
         Private ReadOnly _shape As Shape
         Private ReadOnly _text As String
         Private ReadOnly _act As Boolean
@@ -166,8 +170,8 @@ Namespace Microsoft.Office.Interop.Visio
                 _pos += 1
             End While
             Dim v As Double = Double.Parse(_text.Substring(start, _pos - start), CultureInfo.InvariantCulture)
-            For Each unit As KeyValuePair(Of String, Double) In New Dictionary(Of String, Double) From {{"pt", 1 / 72}, {"mm", 1 / 25.4}, {"cm", 1 / 2.54}, {"in.", 1}, {"in", 1}}
-                If _take(unit.Key) Then Return v * unit.Value
+            For Each unit As Tuple(Of String, Double) In _units
+                If _take(unit.Item1) Then Return v * unit.Item2
             Next
             Return v
         End Function
