@@ -32,12 +32,15 @@ Public Class DirectoryTests
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordGivesTheServersReasonAndCachesNoRoot()
+    Public Sub WrongOrEmptyPasswordGivesTheServersReasonAndCachesNoRoot()
         Dim before As NdadDirectoryEntry = RootDirectories.GetRootDirectory(Domain)
         Dim errorMessage As String = Nothing
+        Dim emptyMessage As String = Nothing
 
         Assert.Null(RootDirectories.GetRootDirectory(Domain, User, "wrong", errorMessage))
         Assert.NotEmpty(errorMessage)
+        Assert.Null(RootDirectories.GetRootDirectory(Domain, User, "", emptyMessage))
+        Assert.Equal(errorMessage, emptyMessage)
         Assert.Same(before, RootDirectories.GetRootDirectory(Domain))
     End Sub
 

@@ -166,7 +166,14 @@ Namespace System.DirectoryServices
             Dim conn As New LdapConnection()
             conn.Connect(server, port)
             Try
-                If Not String.IsNullOrEmpty(Username) Then conn.Bind(LdapConnection.Ldap_V3, Username, Password)
+                If String.IsNullOrEmpty(Username) Then
+                ElseIf String.IsNullOrEmpty(Password) Then
+                    ' Novell's Bind makes a bind with no password anonymous: sent as it is, the server answers it.
+                    Dim reply As LdapResponse = CType(conn.SendRequest(New LdapBindRequest(LdapConnection.Ldap_V3, Username, New SByte() {}, Nothing), Nothing).getResponse(), LdapResponse)
+                    If reply.ResultCode <> LdapException.SUCCESS Then Throw New LdapException(LdapException.resultCodeToString(reply.ResultCode), reply.ResultCode, reply.ErrorMessage)
+                Else
+                    conn.Bind(LdapConnection.Ldap_V3, Username, Password)
+                End If
             Catch ex As LdapException
                 ' As on Windows, a failed bind says why, in the server's words.
                 Throw New Runtime.InteropServices.COMException(ex.Message & ": " & ex.LdapErrorMessage)

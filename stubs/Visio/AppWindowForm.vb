@@ -17,7 +17,6 @@ Namespace Microsoft.Office.Interop.Visio
 
         Friend Sub New(ByVal app As Application)
             _app = app
-            Text = "Microsoft Visio (stand-in)"
             Size = New Drawing.Size(900, 600)
             ' Beside the add-in's windows, which open at the screen's left.
             StartPosition = FormStartPosition.Manual
@@ -70,8 +69,10 @@ Namespace Microsoft.Office.Interop.Visio
             Try
                 _buildMenus()
                 _list.Items.Clear()
+                _props.Items.Clear()
+                Text = "Microsoft Visio (stand-in)"
                 If _window Is Nothing Then Exit Sub
-                Text = _window.Document.Name & " - Microsoft Visio (stand-in)"
+                Text = _window.Document.Name & " - " & Text
                 Dim selected As New List(Of Shape)
                 For Each shp As Shape In _window.Selection
                     selected.Add(shp)
