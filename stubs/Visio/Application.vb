@@ -185,8 +185,8 @@ Namespace Microsoft.Office.Interop.Visio
 
         Friend Sub Activate(ByVal win As Window)
             _activeWindow = win
-            ' Run even with no window left, so that the application window shows the change.
-            Run(Sub() If win IsNot Nothing Then Fire(Sub() _windows.OnActivated(win)))
+            ' With no window left there is no event, but the application window still shows the change.
+            If win Is Nothing Then OnChanged() Else Fire(Sub() _windows.OnActivated(win))
         End Sub
 
         Friend Sub OnChanged()
