@@ -18,7 +18,10 @@ Public Class DirectoryTests
 
     <Fact>
     Public Sub DemoLoginGivesTheDomainRootAndItsChildrenWithMaskedNames()
-        Dim root As NdadNode = NodeCreator.GetNdadNodeWithImmediateChildren(Login(), False)
+        Dim rde As NdadDirectoryEntry = Login()
+        ' The password is not sent in clear: the bind asks for secure authentication.
+        Assert.NotEqual(0, rde.DirectoryEntry.AuthenticationType And System.DirectoryServices.AuthenticationTypes.Secure)
+        Dim root As NdadNode = NodeCreator.GetNdadNodeWithImmediateChildren(rde, False)
 
         Assert.Equal(RootPath, root.AdPath)
         Assert.Equal("domainDNS", root.SchemaClassName)

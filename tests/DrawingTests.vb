@@ -14,8 +14,12 @@ Public Class DrawingTests
         Return team
     End Function
 
+    ''' <summary>The drawing window's Custom Properties window, or Nothing while it is closed.</summary>
     Private Shared Function PropsWindow(ByVal s As DemoSession) As Visio.Window
-        Return s.VisApp.ActiveWindow.Windows.ItemFromID(1658)
+        For Each win As Visio.Window In s.VisApp.ActiveWindow.Windows
+            If win.ID = 1658 Then Return win
+        Next
+        Return Nothing
     End Function
 
     <Fact>
@@ -98,6 +102,13 @@ Public Class DrawingTests
 
         s.Command("LayoutChildren", team.ID)
         Assert.True(Math.Abs(bob.Cells("PinX").ResultIU - team.Cells("PinX").ResultIU) < 1)
+
+        ' With no shape ID, the selected shape's children.
+        bob.Cells("PinX").ResultIU = 20
+        s.VisApp.ActiveWindow.DeselectAll()
+        s.VisApp.ActiveWindow.Select(team, Visio.VisSelectArgs.visSelect)
+        s.Command("LayoutChildren")
+        Assert.True(Math.Abs(bob.Cells("PinX").ResultIU - team.Cells("PinX").ResultIU) < 1)
     End Sub
 
     <Fact>
@@ -144,7 +155,10 @@ Public Class DrawingTests
         Assert.Equal(-1, NetDocMenuItem(s.Doc, "Show AD Explorer").State)
 
         s.Command("ADPropsWin")
-        Assert.False(PropsWindow(s).Visible)
+        Assert.Null(PropsWindow(s))
+        Assert.Equal(0, NetDocMenuItem(s.Doc, "Show AD Properties").State)
+        ' Back to the drawing from another one, whose windows open and close meanwhile.
+        s.VisApp.Documents.Add("").Close()
         Assert.Equal(0, NetDocMenuItem(s.Doc, "Show AD Properties").State)
         s.Command("ADPropsWin")
         Assert.True(PropsWindow(s).Visible)
@@ -229,5 +243,15 @@ Public Class DrawingTests
         Assert.Equal("3", Text(team, "User.NDAD_ExpansionState"))
         connector.Cells("BegTrigger").FormulaU = "_XFTRIGGER(" & team.NameID & "!EventXFMod)"
         Assert.Equal("1", Text(team, "User.NDAD_ExpansionState"))
+
+        ' A connector from a member back to the group closes a loop: the state stands, and
+        ' collapsing the group ends, with the members and every connector deleted.
+        Dim back As Visio.Shape = s.Page.Drop(s.VisApp.ConnectorToolDataObject, 0, 0)
+        back.Cells("BegTrigger").FormulaU = "_XFTRIGGER(" & ShapeOf(s.Page, BobPath).NameID & "!EventXFMod)"
+        back.Cells("EndTrigger").FormulaU = "_XFTRIGGER(" & team.NameID & "!EventXFMod)"
+        Assert.Equal("1", Text(team, "User.NDAD_ExpansionState"))
+        s.Command("Collapse", team.ID)
+        Assert.Null(ShapeOf(s.Page, BobPath))
+        Assert.Equal(0, Connectors(s.Page))
     End Sub
 End Class

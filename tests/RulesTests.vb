@@ -23,6 +23,31 @@ Public Class RulesTests
         member.Cells("User.NDAD_ADPath").FormulaU = """LDAP://localhost/CN=Alice Admin,OU=IT,DC=example,DC=test"""
         Call New NDAD_Shape(team).UpdateExpansionState()
         Assert.Equal("3", Text(team, "User.NDAD_ExpansionState"))
+
+        ' Only the immediate children count, not the grandchildren drawn below them.
+        Dim sales As Visio.Shape = s.DrawNode("LDAP://localhost/OU=Sales,DC=example,DC=test")
+        s.Command("Expand", sales.ID)
+        For Each c As Visio.Connect In sales.FromConnects
+            Dim child As Visio.Shape = c.FromSheet.Connects(2).ToSheet
+            If Text(child, "User.NDAD_ADPath") = TeamPath Then s.Command("Expand", child.ID)
+        Next
+        Call New NDAD_Shape(sales).UpdateExpansionState()
+        Assert.Equal("1", Text(sales, "User.NDAD_ExpansionState"))
+    End Sub
+
+    <Fact>
+    Public Sub PropertyRowsAddedLaterShowTheListItemsOfTheirOwnNumber()
+        Dim s As New DemoSession
+        Dim team As Visio.Shape = s.DrawNode(TeamPath)
+        Dim last As Integer = UtilsBuildShape.DefaultAdPropRowCt + 1
+        Dim names As New List(Of String)
+        For i As Integer = 0 To last
+            names.Add("name" & i)
+        Next
+        team.Cells("Prop.NDAD_ADPropNames").FormulaU = """" & String.Join("/;/", names) & """"
+
+        UtilsBuildShape.AddCustomPropRows(team, last + 1)
+        Assert.Equal("name" & last, Text(team, "Prop.NDAD_ADProp_" & last & ".Label"))
     End Sub
 
     <Fact>

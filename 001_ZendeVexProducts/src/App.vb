@@ -179,11 +179,12 @@ Public Class [App]
     Private Sub _visApp_ConnectionsAdded(ByVal Connects As Vis.Connects) Handles _visApp.ConnectionsAdded
         Try
             Dim conn As Vis.Connect
-            ' Connects is one-based, and only its first connection is examined.
-            conn = Connects(1)
-            If [_connectionOfInterest](conn) Then
-                _solDocs(conn.Document).ConnectionAdded(conn)
-            End If
+            ' Every connection of the event is examined: one paste or glue can add several.
+            For Each conn In Connects
+                If [_connectionOfInterest](conn) Then
+                    _solDocs(conn.Document).ConnectionAdded(conn)
+                End If
+            Next
         Catch ex As Exception
             ' Errors are logged and not rethrown, so they do not reach Visio.
             LogFile.AddError(ex.Message, MethodBase.GetCurrentMethod().Name, Nothing)
@@ -193,10 +194,11 @@ Public Class [App]
     Private Sub _visApp_ConnectionsDeleted(ByVal Connects As Vis.Connects) Handles _visApp.ConnectionsDeleted
         Try
             Dim conn As Vis.Connect
-            conn = Connects(1)
-            If [_connectionOfInterest](conn) Then
-                _solDocs(conn.Document).ConnectionDeleted(conn)
-            End If
+            For Each conn In Connects
+                If [_connectionOfInterest](conn) Then
+                    _solDocs(conn.Document).ConnectionDeleted(conn)
+                End If
+            Next
         Catch ex As Exception
             LogFile.AddError(ex.Message, MethodBase.GetCurrentMethod().Name, Nothing)
         End Try

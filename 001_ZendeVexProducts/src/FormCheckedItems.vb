@@ -31,7 +31,9 @@ Public Class FormCheckedItems
         UtilsVisio.CenterDialogWithVisio(frm)
 
         frm.ShowDialog()
-        Return frm._listVisibilityUpdated
+        Dim result As String = frm._listVisibilityUpdated
+        frm.Dispose()
+        Return result
     End Function
 
     Private ResColShow As String = "Show"

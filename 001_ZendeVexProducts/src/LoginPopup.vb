@@ -47,7 +47,9 @@ Public Class LoginPopup
 
         dlgLogin.ShowDialog()
 
-        Return dlgLogin.m_rootNdadDe
+        Dim rootNdadDe As NdadDirectoryEntry = dlgLogin.m_rootNdadDe
+        dlgLogin.Dispose()
+        Return rootNdadDe
 
     End Function
 

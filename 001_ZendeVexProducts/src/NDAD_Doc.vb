@@ -181,13 +181,13 @@ Public Class NDAD_Doc
         End If
     End Function
     ''' <summary>
-    ''' True only when the anchor bar exists and its parent window is visWin.
+    ''' True only when the anchor bar exists, its parent window is visWin and it is shown.
     ''' </summary>
     Private Function _customFormVisible(ByVal visWin As Visio.Window) As Boolean
         If _visWinCustomForm Is Nothing Then Return False
 
         If _visWinCustomForm.ParentWindow Is visWin Then
-            Return True
+            Return _visWinCustomForm.Visible
         Else
             Return False
         End If
@@ -203,13 +203,18 @@ Public Class NDAD_Doc
     End Function
 
     ''' <summary>
-    ''' Returns Nothing for any window that is not a drawing page window.
+    ''' Returns Nothing for any window that is not a drawing page window, and while the properties
+    ''' window is closed: a closed window is no longer among the drawing window's windows.
     ''' </summary>
     Private Function _getPropsWin(ByVal visWin As Visio.Window) As Visio.Window
         If visWin.Type = Visio.VisWinTypes.visDrawing Then
             If visWin.SubType = Visio.VisWinTypes.visPageWin Then
                 'This is a regular drawing window
-                Return visWin.Windows.ItemFromID(1658)
+                Try
+                    Return visWin.Windows.ItemFromID(1658)
+                Catch ex As Exception
+                    Return Nothing
+                End Try
             End If
 
         End If
@@ -240,7 +245,7 @@ Public Class NDAD_Doc
 
         If Not _visWinCustomForm Is Nothing Then
 
-            If _visWinCustomForm.Parent Is visWin Then
+            If _visWinCustomForm.ParentWindow Is visWin Then
                 'We need to show it instead of disposing it.
                 _visWinCustomForm.Visible = True
                 Exit Sub
@@ -288,12 +293,12 @@ Public Class NDAD_Doc
                 Exit Sub
             End If
         Catch ex As Exception
-            'Not this window
+            LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name, Nothing)
         End Try
     End Sub
     ''' <summary>
-    ''' The properties window is closed rather than hidden. The WindowOpened and BeforeWindowClosed
-    ''' handlers then set the menu check state.
+    ''' The properties window is closed rather than hidden, and opened again with Visio's command
+    ''' for it (1312). The WindowOpened and BeforeWindowClosed handlers then set the menu check state.
     ''' </summary>
     Private Sub _togglePropsWinVisibility()
         Dim visActiveWin As Visio.Window = _visApp.ActiveWindow
@@ -301,7 +306,9 @@ Public Class NDAD_Doc
             If visActiveWin.SubType = Visio.VisWinTypes.visPageWin Then
                 Dim visPropsWin As Visio.Window = Me._getPropsWin(visActiveWin)
 
-                If visPropsWin.Visible Then
+                If visPropsWin Is Nothing Then
+                    _visApp.DoCmd(1312)
+                ElseIf visPropsWin.Visible Then
                     visPropsWin.Close()
                 Else
                     visPropsWin.Visible = True
@@ -363,6 +370,9 @@ Public Class NDAD_Doc
 
 
         Catch ex As Exception
+            LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name, Nothing)
+            ' The placeholder goes back, so the next expansion tries again.
+            If treeNode.Nodes.Count = 0 Then treeNode.AddDummyChild()
         End Try
 
     End Sub
@@ -378,8 +388,8 @@ Public Class NDAD_Doc
             _customMenu.SetMenuADBrowserState(False)
         End If
 
-        'Handle the AD Props form
-        If _isPropsWindow(Window) Then
+        'Handle the AD Props form of this document's window
+        If _isPropsWindow(Window) AndAlso _isSolutionDocWindow(Window.ParentWindow) Then
             _customMenu.SetMenuPropsState(False)
         End If
 
@@ -389,13 +399,14 @@ Public Class NDAD_Doc
         If Me._isSolutionDocWindow(Window) Then
             ' On activation, both menu checks are recomputed for the newly active window.
             _customMenu.SetMenuADBrowserState(Me._customFormVisible(Window))
-            _customMenu.SetMenuPropsState(Me._getPropsWin(Window).Visible)
+            Dim visPropsWin As Visio.Window = Me._getPropsWin(Window)
+            _customMenu.SetMenuPropsState(Not visPropsWin Is Nothing AndAlso visPropsWin.Visible)
 
         End If
     End Sub
 
     Private Sub _visWins_WindowOpened(ByVal Window As Microsoft.Office.Interop.Visio.Window) Handles _visWins.WindowOpened
-        If _isPropsWindow(Window) Then
+        If _isPropsWindow(Window) AndAlso _isSolutionDocWindow(Window.ParentWindow) Then
             _customMenu.SetMenuPropsState(True)
         End If
     End Sub

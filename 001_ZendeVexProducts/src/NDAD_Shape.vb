@@ -393,10 +393,11 @@ Public Class NDAD_Shape
         Next
         Return arrConns
     End Function
-    Private Sub m_getConnectedSubShapes(ByVal visShp As Visio.Shape, ByRef arrChildShapes As ArrayList, ByRef arrConnShapes As ArrayList)
+    Private Sub m_getConnectedSubShapes(ByVal visShp As Visio.Shape, ByRef arrChildShapes As ArrayList, ByRef arrConnShapes As ArrayList, Optional ByVal allLevels As Boolean = True)
         'Recurses the shape, extracts all 2D subshapes connected to it by branches from only it's 1D parent connectors
         '  [out] arrChildShapes: the child shapes extracted from the shape
         '  [out] arrConnShapes: the 1D connectors used to frame the tree
+        '  [in] allLevels: False stops at the shape's immediate children
 
         Dim arrNodeShapes As New ArrayList
         Dim arrSolTreeShapes As New ArrayList
@@ -417,6 +418,9 @@ Public Class NDAD_Shape
 
                         'If connector connected to node, and, the node is a solutionShape, then cache the node.
                         If UtilsVisio.IsSolutionShape(visShpNode) Then
+                            ' A shape already collected is not descended into again, so a connector
+                            ' drawn back to an ancestor cannot make the walk go round for ever.
+                            Dim isNewNode As Boolean = arrChildShapes Is Nothing OrElse Not arrChildShapes.Contains(visShpNode)
                             ' Either output list may be Nothing, in which case it is not
                             ' collected. The Contains checks keep each list free of duplicates
                             ' when several connectors reach the same shape.
@@ -431,7 +435,7 @@ Public Class NDAD_Shape
                                     arrChildShapes.Add(visShpNode)
                                 End If
                             End If
-                            If Not arrNodeShapes.Contains(visShpNode) Then
+                            If isNewNode AndAlso Not arrNodeShapes.Contains(visShpNode) Then
                                 arrNodeShapes.Add(visShpNode)
                             End If
                         End If
@@ -442,15 +446,17 @@ Public Class NDAD_Shape
 
         'Recurse with each of the captured nodeShapes
         Dim visShpChild As Visio.Shape
-        ' Recurses into every child found at this level, so the results cover all depths.
-        For Each visShpChild In arrNodeShapes
-            m_getConnectedSubShapes(visShpChild, arrChildShapes, arrConnShapes)
-        Next
+        ' Recurses into every new child found at this level, so the results cover all depths.
+        If allLevels Then
+            For Each visShpChild In arrNodeShapes
+                m_getConnectedSubShapes(visShpChild, arrChildShapes, arrConnShapes)
+            Next
+        End If
 
     End Sub
     Private Function m_getImmediateChildShapes(ByVal visShp As Visio.Shape) As ArrayList
         Dim arrChildShapes As New ArrayList
-        m_getConnectedSubShapes(visShp, arrChildShapes, Nothing)
+        m_getConnectedSubShapes(visShp, arrChildShapes, Nothing, False)
         Return arrChildShapes
     End Function
     Private Function m_getParentShape(ByVal visShp As Visio.Shape) As Visio.Shape

@@ -147,7 +147,7 @@ Public Class NDAD_VisioDoc
 
             ' layout the selection
             Dim visWnd As Visio.Window = Me._visApp.ActiveWindow
-            Dim visShp As Visio.Shape = Me._visApp.ActivePage.Shapes.ItemFromID(id)
+            Dim visShp As Visio.Shape = Me._getMarkerShape(id)
             ' Argument 1 is visDeselect. SelectAllSubdirs selected the marker and its subtree, and
             ' removing the marker leaves only its children and connectors for the layout.
             visWnd.Select(visShp, 1)                ' select entire shape
@@ -382,8 +382,9 @@ Public Class NDAD_VisioDoc
             sel = UtilsVisio.ActiveWindow(Me._visDoc).Selection
         End If
 
-        ' make sure to remove any non-solution shapes
-        For Each visShp In sel
+        ' make sure to remove any non-solution shapes; from the last, as each removal shifts the rest
+        For i As Integer = sel.Count To 1 Step -1
+            visShp = sel(i)
             If UtilsVisio.IsSolutionShape(visShp) = False Then
                 sel.Select(visShp, 1)
             End If
@@ -712,6 +713,7 @@ Public Class NDAD_VisioDoc
             Me.LayoutChildren(visShp.ID)
 
         Catch ex As Exception
+            LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name, Nothing)
         Finally
             ' Always restored, even when the drop fails or exits early.
             Me._visApp.DeferRecalc = 0 ' ie False

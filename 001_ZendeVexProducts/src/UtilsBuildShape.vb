@@ -166,11 +166,11 @@ Public Class UtilsBuildShape
             Dim propRowName As String = "NDAD_ADProp_" & (iRow + iCurRowCt).ToString
             Dim theRow As Visio.Row = UtilsVisio.GetOrAddPropRow(shp, propRowName)
 
-            ' Label and value are item iRow of the "/;/"-separated lists. GUARD stops Visio from
-            ' replacing the formula.
-            theRow.Cell(CellPropLabel).FormulaForceU = ("GUARD(INDEX([INDEX], Prop.NDAD_ADPropNames, " & Chr(34) & "/;/" & Chr(34) & "))").Replace("[INDEX]", iRow.ToString)
+            ' Label and value are the item of the row's own number in the "/;/"-separated lists.
+            ' GUARD stops Visio from replacing the formula.
+            theRow.Cell(CellPropLabel).FormulaForceU = ("GUARD(INDEX([INDEX], Prop.NDAD_ADPropNames, " & Chr(34) & "/;/" & Chr(34) & "))").Replace("[INDEX]", (iRow + iCurRowCt).ToString)
 
-            theRow.Cell(CellPropVal).FormulaForceU = ("GUARD(INDEX([INDEX], Prop.NDAD_ADPropValues, " & Chr(34) & "/;/" & Chr(34) & "))").Replace("[INDEX]", iRow.ToString)
+            theRow.Cell(CellPropVal).FormulaForceU = ("GUARD(INDEX([INDEX], Prop.NDAD_ADPropValues, " & Chr(34) & "/;/" & Chr(34) & "))").Replace("[INDEX]", (iRow + iCurRowCt).ToString)
 
             ' The row hides itself while its value is empty, so unused slots stay out of view.
             theRow.Cell(CellPropInvis).FormulaForceU = "STRSAME(Prop." & propRowName & ",'')".Replace("'", Chr(34))
@@ -289,7 +289,7 @@ Public Class UtilsBuildShape
         shp.Cells("Actions.ADProps.BeginGroup").FormulaU = "True"
 
         _addActionRow(shp, "ADCallout", Chr(34) & "Add AD Property Callout" & Chr(34), actionADCallout)
-        shp.Cells("Actions.ADProps.BeginGroup").FormulaU = "True"
+        shp.Cells("Actions.ADCallout.BeginGroup").FormulaU = "True"
 
     End Sub
 #End Region

@@ -194,7 +194,7 @@ Public Class UtilsDomain
                     lsNetDomains.Add(nr.lpRemoteName)
 
                     ' on to the next one:
-                    lpbuffer = New IntPtr(lpbuffer.ToInt32 + Len(nr))
+                    lpbuffer = New IntPtr(lpbuffer.ToInt64 + Marshal.SizeOf(nr))
                 Next
             Loop Until (dwResultEnum = ERROR_NO_MORE_ITEMS)
 
@@ -244,7 +244,7 @@ Public Class UtilsDomain
             directoryEntry1.Username = domainName & "\" & userName
             directoryEntry1.Password = password
 
-            directoryEntry1.AuthenticationType = AuthenticationTypes.Delegation
+            directoryEntry1.AuthenticationType = AuthenticationTypes.Secure Or AuthenticationTypes.Delegation
 
             ' DirectoryEntry binds lazily, so a wrong password shows up on first use of the
             ' returned entry, not here.

@@ -1,6 +1,7 @@
 ' Replacement for the members of System.DirectoryServices that the add-in calls: Mono's own
 ' DirectoryEntry throws NotImplementedException from Guid. The LDAP work is handed to Mono's
-' Novell.Directory.Ldap. Paths are LDAP://server/DN and LDAP://server/RootDSE.
+' Novell.Directory.Ldap. Paths are LDAP://server/DN and LDAP://server/RootDSE. A bind is a simple
+' bind whatever AuthenticationType asks for: that library has no Kerberos or NTLM.
 Imports Novell.Directory.Ldap
 
 Namespace System.DirectoryServices

@@ -93,7 +93,7 @@ Namespace Microsoft.Office.Interop.Visio
         ''' <summary>The Custom Properties window: the visible Prop rows of the first selected shape.</summary>
         Private Sub _showProps(ByVal selected As List(Of Shape))
             _props.Items.Clear()
-            _props.Visible = _window.Windows.ItemFromID(1658).Visible
+            _props.Visible = _window.CustomProperties.Visible
             If selected.Count = 0 Then Exit Sub
             For Each rowName As String In selected(0).RowNames(VisSectionIndices.visSectionProp)
                 If _cell(selected(0), "Prop." & rowName & ".Invisible") = "1" Then Continue For

@@ -100,7 +100,7 @@ Namespace Microsoft.Office.Interop.Visio
 
         ''' <summary>
         ''' Runs a Visio command: 1023 (Delete) deletes the active window's selection within that
-        ''' command's scope, 1312 shows the Custom Properties window.
+        ''' command's scope, 1312 opens the Custom Properties window.
         ''' </summary>
         Public Sub DoCmd(ByVal CommandID As Short)
             Select Case CommandID
@@ -114,7 +114,8 @@ Namespace Microsoft.Office.Interop.Visio
                             End Try
                         End Sub)
                 Case 1312
-                    _activeWindow.Windows.ItemFromID(1658).Visible = True
+                    If Not _activeWindow.Windows.List.Contains(_activeWindow.CustomProperties) Then _activeWindow.Windows.List.Add(_activeWindow.CustomProperties)
+                    _activeWindow.CustomProperties.Visible = True
             End Select
         End Sub
 
@@ -326,6 +327,8 @@ Namespace Microsoft.Office.Interop.Visio
         Public Property Caption As String
         Public Property ParentWindow As Window
         Public Property ID As Integer = -1
+        ''' <summary>A drawing window's built-in Custom Properties window, open or closed.</summary>
+        Friend ReadOnly CustomProperties As Window
 
         Friend Sub New(ByVal app As Application, ByVal doc As Document, ByVal page As Page, ByVal type As VisWinTypes, ByVal caption As String)
             _app = app
@@ -336,10 +339,10 @@ Namespace Microsoft.Office.Interop.Visio
             _windows = New Windows(app, Me)
             If type = VisWinTypes.visDrawing Then
                 ' Every drawing window has the built-in Custom Properties window.
-                Dim props As New Window(app, doc, Nothing, VisWinTypes.visAnchorBarBuiltIn, "Custom Properties")
-                props.ID = 1658
-                props.ParentWindow = Me
-                _windows.List.Add(props)
+                CustomProperties = New Window(app, doc, Nothing, VisWinTypes.visAnchorBarBuiltIn, "Custom Properties")
+                CustomProperties.ID = 1658
+                CustomProperties.ParentWindow = Me
+                _windows.List.Add(CustomProperties)
             End If
         End Sub
 
@@ -371,13 +374,6 @@ Namespace Microsoft.Office.Interop.Visio
         Public ReadOnly Property Page As Page
             Get
                 Return _page
-            End Get
-        End Property
-
-        Public ReadOnly Property Parent As Object
-            Get
-                If ParentWindow IsNot Nothing Then Return ParentWindow
-                Return _app
             End Get
         End Property
 
@@ -437,13 +433,13 @@ Namespace Microsoft.Office.Interop.Visio
             _app.OnChanged()
         End Sub
 
-        ''' <summary>A built-in window is only hidden, so it can be shown again.</summary>
+        ''' <summary>A closed window leaves its parent's windows; a built-in one comes back with its command.</summary>
         Public Sub Close()
             RaiseEvent BeforeWindowClosed(Me)
             _app.Fire(Sub() _app.Windows.OnClosing(Me))
             _visible = False
             _showContent()
-            If ParentWindow IsNot Nothing AndAlso ID <> 1658 Then ParentWindow.Windows.List.Remove(Me)
+            If ParentWindow IsNot Nothing Then ParentWindow.Windows.List.Remove(Me)
             _app.OnChanged()
         End Sub
 
