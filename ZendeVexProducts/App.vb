@@ -5,7 +5,6 @@ Imports Microsoft.Office.Interop
 
 Imports Vis = Microsoft.Office.Interop.Visio
 Imports Shape = Microsoft.Office.Interop.Visio.Shape
-Imports Connect = Microsoft.Office.Interop.Visio.Connect
 Imports System.Windows.Forms
 
 ''' <summary>

@@ -1,4 +1,3 @@
-Imports NDAD.ADEngine
 ''' <summary>
 ''' Panel that switches between licensed, demo and not-licensed layouts from App.NdadLicense; a
 ''' Nothing root entry means no one is logged in.

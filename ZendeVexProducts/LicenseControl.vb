@@ -1,4 +1,3 @@
-Imports NDAD.ADEngine
 ''' <summary>
 ''' Panel offering to obtain a licence or run in demo mode; it fills the panel it is given.
 ''' </summary>

@@ -1,4 +1,3 @@
-Imports ZendeVex.Products.VisioNDS
 Imports Microsoft.Office.Interop
 
 ' Wraps Visio.Document, handles all events for the document.
