@@ -536,9 +536,8 @@ Public Class NDAD_Shape
 
         Const cellName As String = "User.NDAD_ExpansionState"
 
-        ' Flag 0 checks only the shape's local cells. A missing cell only asserts in debug builds
-        ' and is otherwise skipped silently.
-        If visShp.CellExists(cellName, 0) = True Then
+        ' A missing cell only asserts in debug builds and is otherwise skipped silently.
+        If visShp.CellExists(cellName, Visio.VisExistsFlags.visExistsAnywhere) = True Then
             ' The enum's integer value is written as the cell formula.
             visShp.Cells(cellName).FormulaForceU = CInt(value).ToString
         Else

@@ -147,9 +147,9 @@ Public Class NDAD_VisioDoc
             ' layout the selection
             Dim visWnd As Visio.Window = Me._visApp.ActiveWindow
             Dim visShp As Visio.Shape = Me._getMarkerShape(id)
-            ' Argument 1 is visDeselect. SelectAllSubdirs selected the marker and its subtree, and
-            ' removing the marker leaves only its children and connectors for the layout.
-            visWnd.Select(visShp, 1)                ' select entire shape
+            ' SelectAllSubdirs selected the marker and its subtree, and removing the marker leaves
+            ' only its children and connectors for the layout.
+            visWnd.Select(visShp, Visio.VisSelectArgs.visDeselect)                ' select entire shape
             LayoutSelection()
             visWnd.DeselectAll()
 
@@ -157,7 +157,7 @@ Public Class NDAD_VisioDoc
             ' marker put back in the selection.
             If (id <= 0) Then
                 ' reselect the marker shape
-                visWnd.Select(visShp, 2) ' add to selection
+                visWnd.Select(visShp, Visio.VisSelectArgs.visSelect) ' add to selection
             End If
 
         Catch ex As Exception
@@ -376,7 +376,7 @@ Public Class NDAD_VisioDoc
         If id > 0 Then
             visShp = Me._getShapeByID(id)
             sel = UtilsVisio.MakeEmptySelection(visShp)
-            sel.Select(visShp, 2)
+            sel.Select(visShp, Visio.VisSelectArgs.visSelect)
         Else
             sel = UtilsVisio.ActiveWindow(Me._visDoc).Selection
         End If
@@ -385,7 +385,7 @@ Public Class NDAD_VisioDoc
         For i As Integer = sel.Count To 1 Step -1
             visShp = sel(i)
             If UtilsVisio.IsSolutionShape(visShp) = False Then
-                sel.Select(visShp, 1)
+                sel.Select(visShp, Visio.VisSelectArgs.visDeselect)
             End If
         Next
 
@@ -489,11 +489,11 @@ Public Class NDAD_VisioDoc
                 ' add all the shapes
                 visSel = UtilsVisio.MakeEmptySelection(Me._shapesToDelete(0))
                 For Each visSelShp In Me._shapesToDelete
-                    visSel.Select(visSelShp, 2)
+                    visSel.Select(visSelShp, Visio.VisSelectArgs.visSelect)
 
                     ndadShp = New NDAD_Shape(visSelShp)
                     For Each visConnShp As Visio.Shape In ndadShp.GetConnectors
-                        visSel.Select(visConnShp, 2)
+                        visSel.Select(visConnShp, Visio.VisSelectArgs.visSelect)
                     Next
                 Next
                 visSel.Delete()
@@ -527,7 +527,7 @@ Public Class NDAD_VisioDoc
 
                     ' add all the children
                     For Each visShp As Visio.Shape In ndadShp.GetAllChildren
-                        visSelTotal.Select(visShp, 2)
+                        visSelTotal.Select(visShp, Visio.VisSelectArgs.visSelect)
                     Next
                 Next
                 visSelTotal.Layout()
@@ -610,7 +610,7 @@ Public Class NDAD_VisioDoc
                 If visSelNonSols Is Nothing Then
                     visSelNonSols = UtilsVisio.MakeEmptySelection(visSelShp)
                 End If
-                visSelNonSols.Select(visSelShp, 2)
+                visSelNonSols.Select(visSelShp, Visio.VisSelectArgs.visSelect)
 
                 ' if the non-solution shape is a dynamic connector
                 ' then add the parent shapes to the list of nodes

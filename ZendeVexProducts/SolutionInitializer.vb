@@ -32,9 +32,9 @@ Public Class SolutionInitializer
         DocSheet = visDoc.DocumentSheet
         ' CellExists is tested before each Cells read. Both values must match exactly, so a
         ' version of "2.00" is not a solution document.
-        If DocSheet.CellExists(ClassDocUserCell, 0) <> 0 AndAlso _
+        If DocSheet.CellExists(ClassDocUserCell, VI.VisExistsFlags.visExistsAnywhere) <> 0 AndAlso _
            DocSheet.Cells(ClassDocUserCell).ResultStr(VI.VisUnitCodes.visNoCast) = ClassDocFormula AndAlso _
-           DocSheet.CellExists(ClassDocVersionUserCell, 0) <> 0 AndAlso _
+           DocSheet.CellExists(ClassDocVersionUserCell, VI.VisExistsFlags.visExistsAnywhere) <> 0 AndAlso _
            DocSheet.Cells(ClassDocVersionUserCell).ResultStr(VI.VisUnitCodes.visNoCast) = ClassDocVersionFormula Then
             Return True
         Else

@@ -92,7 +92,7 @@ Public Class UtilsBuildShape
 
             ' An existing tag row is left untouched, so repeated setup does not duplicate it.
             If shp.CellExists(cellPath, Visio.VisExistsFlags.visExistsAnywhere) = False Then
-                shp.AddNamedRow(Visio.VisSectionIndices.visSectionSmartTag, smartTagName, 0)
+                shp.AddNamedRow(Visio.VisSectionIndices.visSectionSmartTag, smartTagName, Visio.VisRowTags.visTagDefault)
                 shp.Cells(cellPath & ".Y").FormulaU = "Height"
                 shp.Cells(cellPath & ".TagName").FormulaU = Chr(34) & "NDAD" & Chr(34)
 
@@ -135,16 +135,16 @@ Public Class UtilsBuildShape
 
         ' Concern: slow -- this formula cannot be evaluated, at all (or at least not quickly), until
         '          the time when we populate it with real data.
-        theRow.Cell(0).FormulaForceU = UtilsVisio.QuoteString(Nothing)
-        ' Cell 6 is Invisible. This row and NDAD_ADPropValues hold "/;/"-separated lists that the
+        theRow.Cell(CellPropVal).FormulaForceU = UtilsVisio.QuoteString(Nothing)
+        ' This row and NDAD_ADPropValues are hidden; they hold "/;/"-separated lists that the
         ' numbered AD rows unpack.
-        theRow.Cell(6).ResultIU = 1
+        theRow.Cell(CellPropInvis).ResultIU = 1
 
         ' update my current property values
         propRowName = "NDAD_ADPropValues"
         theRow = UtilsVisio.GetOrAddPropRow(shp, propRowName)
-        theRow.Cell(0).FormulaForceU = UtilsVisio.QuoteString(Nothing)
-        theRow.Cell(6).ResultIU = 1
+        theRow.Cell(CellPropVal).FormulaForceU = UtilsVisio.QuoteString(Nothing)
+        theRow.Cell(CellPropInvis).ResultIU = 1
     End Sub
 
     Private Shared Sub _addCustomPropRows(ByVal shp As Visio.Shape, ByVal iNumAdPropRowsTotal As Integer)
@@ -234,7 +234,7 @@ Public Class UtilsBuildShape
             If shp Is Nothing Then Exit Sub
 
             If shp.CellExists(rowName, Visio.VisExistsFlags.visExistsAnywhere) = False Then
-                shp.AddNamedRow(Visio.VisSectionIndices.visSectionAction, nameWithoutAction, 0)
+                shp.AddNamedRow(Visio.VisSectionIndices.visSectionAction, nameWithoutAction, Visio.VisRowTags.visTagDefault)
                 shp.Cells(rowName).FormulaU = menuFormula
                 shp.Cells(cellTagName).FormulaU = Chr(34) & "NDAD" & Chr(34)
                 shp.Cells(cellAction).FormulaU = actionFormula

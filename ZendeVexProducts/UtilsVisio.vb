@@ -95,7 +95,7 @@ Public Class UtilsVisio
         shapeDocSheet = visDoc.DocumentSheet
         ' CellExists returns 0 for a missing cell; reading Cells on a missing name raises, so
         ' existence is checked first.
-        If Not shapeDocSheet.CellExists("User.ClassDocument", 0) = 0 Then
+        If Not shapeDocSheet.CellExists("User.ClassDocument", VisExistsFlags.visExistsAnywhere) = 0 Then
             ' The marker must match exactly; any other value, or no cell at all, returns False.
             If CType(shapeDocSheet.Cells("User.ClassDocument"), Visio.Cell).ResultStr(VisUnitCodes.visNoCast) = "ZendeVex.Products.NetDocAD" Then
                 Return True
@@ -298,7 +298,7 @@ Public Class UtilsVisio
 
         ' Don't use shpReference.Cells because it raises an error
         '   when cell doesn't exist (Visio 2000, Technical Beta 2).
-        If visShp.CellExists(sCellname, 0) = 0 Then
+        If visShp.CellExists(sCellname, VisExistsFlags.visExistsAnywhere) = 0 Then
             Return False   '*****EXIT FUNCTION...Cell does NOT exist. 
         End If
 

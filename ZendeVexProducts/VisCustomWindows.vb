@@ -17,8 +17,9 @@ Imports System.Windows.Forms
 
     Public Function AddCustomAnchorBar(ByVal visContainerWin As Visio.Window, ByVal caption As String) As Visio.Window
         Dim win As Visio.Window
-        Dim winState As Visio.VisWindowStates = CType(&H18000009, Visio.VisWindowStates)
-        Dim winType As Visio.VisWinTypes = CType(10, Visio.VisWinTypes)
+        Dim winState As Visio.VisWindowStates = Visio.VisWindowStates.visWSDockedLeft Or Visio.VisWindowStates.visWSDockedBottom Or _
+                                                 Visio.VisWindowStates.visWSVisible Or Visio.VisWindowStates.visWSRestored
+        Dim winType As Visio.VisWinTypes = Visio.VisWinTypes.visAnchorBarAddon
         ' Added to the given container window rather than the active window.
         win = visContainerWin.Windows.Add( _
                 caption, _
@@ -32,8 +33,9 @@ Imports System.Windows.Forms
     Public Function AddCustomStencilWindow(ByVal visApp As Visio.Application, ByVal caption As String, ByVal windowStates As Object, ByVal windowTypes As Object) As Visio.Window
         Dim win As Visio.Window
 
-        Dim winState As Visio.VisWindowStates = CType(&H18000009, Visio.VisWindowStates)
-        Dim winType As Visio.VisWinTypes = CType(11, Visio.VisWinTypes)
+        Dim winState As Visio.VisWindowStates = Visio.VisWindowStates.visWSDockedLeft Or Visio.VisWindowStates.visWSDockedBottom Or _
+                                                 Visio.VisWindowStates.visWSVisible Or Visio.VisWindowStates.visWSRestored
+        Dim winType As Visio.VisWinTypes = Visio.VisWinTypes.visDockedStencilAddon
         win = visApp.ActiveWindow.Windows.Add( _
             caption, _
             winState, _

@@ -615,7 +615,7 @@ Public Class VisManyMaster
 
 	#Region "Private Methods"
 		Private Function _getCell(ByVal cellNameU As String) As CellSrc
-			If _visShp.CellExistsU(cellNameU,0) = 0 Then Return Nothing
+			If _visShp.CellExistsU(cellNameU,Visio.VisExistsFlags.visExistsAnywhere) = 0 Then Return Nothing
 			If _hshCells Is Nothing Then _hshCells = New Hashtable
 
 			If _hshCells.Contains(cellNameU) = False then

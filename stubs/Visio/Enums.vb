@@ -11,6 +11,7 @@ Namespace Microsoft.Office.Interop.Visio
         visApplication = 5
         visAnchorBarBuiltIn = 6
         visAnchorBarAddon = 10
+        visDockedStencilAddon = 11
         visPageWin = 128
     End Enum
 
@@ -66,13 +67,14 @@ Namespace Microsoft.Office.Interop.Visio
     End Enum
 
     Public Enum VisExistsFlags As Short
-        visExistsLocally = 0
-        visExistsAnywhere = 1
+        visExistsAnywhere = 0
     End Enum
 
     Public Enum VisWindowStates As Integer
-        visWSVisible = &H1
-        visWSFloating = &H8
+        visWSDockedLeft = &H1
+        visWSDockedBottom = &H8
+        visWSVisible = &H8000000
+        visWSRestored = &H10000000
     End Enum
 
     Public Enum VisUIObjSets As Short
