@@ -28,10 +28,10 @@ Public Class AboutBox
         ' "or contact: " is 12 characters, so the link starts at the address.
         Me.uxLnkSupportEmail.LinkArea = New LinkArea("or contact: ".Length, _mailSupport.Length)
 
-        Dim sTemp As String = "For comments, ideas, and feature requests, contact: "
-        Me.uxLnkComments.Text = sTemp & _mailComments
-        ' The link starts after sTemp, so rewording sTemp keeps the link aligned.
-        Me.uxLnkComments.LinkArea = New LinkArea(sTemp.Length, _mailComments.Length)
+        Dim commentsPrefix As String = "For comments, ideas, and feature requests, contact: "
+        Me.uxLnkComments.Text = commentsPrefix & _mailComments
+        ' The link starts after the prefix, so rewording the prefix keeps the link aligned.
+        Me.uxLnkComments.LinkArea = New LinkArea(commentsPrefix.Length, _mailComments.Length)
 
         Me.uxCmdOk.Text = "OK"
         Me.uxCmdClearLog.Text = "Clear log file"

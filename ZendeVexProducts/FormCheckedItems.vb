@@ -7,7 +7,7 @@ Public Class FormCheckedItems
     ''' Shows the dialog modally and returns the visible indices joined by sepIndices. If the user
     ''' cancels, the list passed in is returned unchanged.
     ''' </summary>
-    Public Shared Function GetVisbilityList( _
+    Public Shared Function GetVisibilityList( _
         ByVal formCaption As String, _
         ByVal listNames As String, _
         ByVal listVals As String, _
@@ -49,7 +49,7 @@ Public Class FormCheckedItems
     Private _listVisibilityOriginal As String
     Private _listVisibilityUpdated As String
 
-    Private Function _getVisibiltyList() As String
+    Private Function _getVisibilityList() As String
         Dim visList As String = String.Empty
 
         Dim li As ListViewItem
@@ -197,7 +197,7 @@ Public Class FormCheckedItems
         Me.uxLstView.Items.Add(li)
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormCheckedItems_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         m_setUiStrings()
         m_addItems()
 
@@ -222,7 +222,7 @@ Public Class FormCheckedItems
     End Sub
 
     Private Sub uxCmdOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uxCmdOk.Click
-        _listVisibilityUpdated = _getVisibiltyList()
+        _listVisibilityUpdated = _getVisibilityList()
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub

@@ -49,12 +49,12 @@ Public Class HighlightShape
         ' The circle's diameter is the diagonal plus a margin, so it reaches past the corners.
         ' For example, width 1 and height 1 give a diagonal of about 1.414 and a diameter of
         ' about 1.514.
-        Dim connerDist As Double = Math.Sqrt(Math.Pow(width, 2) + Math.Pow(height, 2))
+        Dim cornerDist As Double = Math.Sqrt(Math.Pow(width, 2) + Math.Pow(height, 2))
 
         'Expension of the shape needed to cover up the icon box
         Dim circleExtra As Double = 0.1
         Dim visShape As Visio.Shape
-        Dim diameter As Double = connerDist + circleExtra
+        Dim diameter As Double = cornerDist + circleExtra
 
         visShape = m_visShp.ContainingPage.DrawOval(0, 0, diameter, diameter)
 

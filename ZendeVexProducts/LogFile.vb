@@ -124,7 +124,7 @@ Public Class LogFile
 		Dim classNode As System.Xml.XmlElement = _xmlDoc.CreateElement("Class")
 		Dim dt As System.Xml.XmlElement = _xmlDoc.CreateElement("Date")
 		Dim tm As System.Xml.XmlElement = _xmlDoc.CreateElement("Time")
-		Dim message2 As System.Xml.XmlElement = _xmlDoc.CreateElement("Error")
+		Dim errorNode As System.Xml.XmlElement = _xmlDoc.CreateElement("Error")
 		Dim procNameNode As System.Xml.XmlElement = _xmlDoc.CreateElement("AtProc")
 		Dim extraInfoNode As System.Xml.XmlElement = _xmlDoc.CreateElement("Info")
 
@@ -142,7 +142,7 @@ Public Class LogFile
 		' all of which are members of the node "message"
 
 		classNode.InnerText = itemClass
-		message2.InnerText = message
+		errorNode.InnerText = message
 		procNameNode.InnerText = procName
 		extraInfoNode.InnerText = extraInfo
 
@@ -150,7 +150,7 @@ Public Class LogFile
 		messageNode.AppendChild(dt)
 		messageNode.AppendChild(tm)
 		messageNode.AppendChild(dtCombined)
-		messageNode.AppendChild(message2)
+		messageNode.AppendChild(errorNode)
 		messageNode.AppendChild(procNameNode)
 		messageNode.AppendChild(extraInfoNode)
 
@@ -223,10 +223,10 @@ Public Class LogFile
 	Private Function _getAssemblyPath() As String
 		Try
 			' Begin with _location_ of log file.
-			Dim assemblyName As System.Reflection.Assembly
-			assemblyName = System.Reflection.Assembly.GetExecutingAssembly()
+			Dim executingAssembly As System.Reflection.Assembly
+			executingAssembly = System.Reflection.Assembly.GetExecutingAssembly()
 			Dim fi As System.IO.FileInfo
-			fi = New System.IO.FileInfo(assemblyName.Location)
+			fi = New System.IO.FileInfo(executingAssembly.Location)
 			Dim dirPath As String
 			dirPath = fi.DirectoryName()
 			Return dirPath

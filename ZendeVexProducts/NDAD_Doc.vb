@@ -90,7 +90,7 @@ Public Class NDAD_Doc
         ' A command string not listed below is ignored.
         Select Case arr(0)
             Case MyResources.Commands.ADExplorerWin
-                Me.ToggleCustWinVisibilty(_visApp.ActiveWindow)
+                Me.ToggleCustWinVisibility(_visApp.ActiveWindow)
 
             Case MyResources.Commands.ADPropsWin
                 Me._togglePropsWinVisibility()
@@ -167,7 +167,7 @@ Public Class NDAD_Doc
         End Try
     End Sub
 
-    Public Sub ToggleCustWinVisibilty(ByVal visActiveWin As Visio.Window)
+    Public Sub ToggleCustWinVisibility(ByVal visActiveWin As Visio.Window)
         _toggleCustWinVisibility(visActiveWin)
     End Sub
 #Region " Private Utility Methods"

@@ -8,12 +8,12 @@ Public Class NDAD_Settings
     Public Sub New()
 
     End Sub
-    ReadOnly Property Bob() As Boolean
+    ReadOnly Property WarnTooManyChildren() As Boolean
         Get
         End Get
     End Property
 
-    ReadOnly Property Steve() As Integer
+    ReadOnly Property TooManyChildrenLimit() As Integer
         Get
         End Get
     End Property

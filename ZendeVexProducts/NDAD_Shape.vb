@@ -36,7 +36,7 @@ Public Class NDAD_Shape
         Dim visApp As Visio.Application = m_visShp.Application
 
         Try
-            Dim ndadNode As NdadNode = NodeCreator.GetNdadNodeWithImmediateChildren2(m_domainName, m_adPath, True)
+            Dim ndadNode As NdadNode = NodeCreator.GetNdadNodeWithConfirmedChildren(m_domainName, m_adPath, True)
             ' A Nothing node means the AD path could not be resolved. The user is told and the
             ' shape is highlighted before returning.
             If ndadNode Is Nothing Then

@@ -212,7 +212,7 @@ Public Class NDAD_VisioDoc
                 Dim indices As String = shp.CellsU("User.indices").ResultStr(Visio.VisUnitCodes.visNoCast)
                 Dim sep As String = shp.CellsU("User.sep").ResultStr(Visio.VisUnitCodes.visNoCast)
 
-                Dim result As String = FormCheckedItems.GetVisbilityList("NetDoc AD", names, values, indices, sep, ";", Me._visApp)
+                Dim result As String = FormCheckedItems.GetVisibilityList("NetDoc AD", names, values, indices, sep, ";", Me._visApp)
                 ' The dialog result is wrapped in quotes so the cell holds a string, and
                 ' FormulaForceU writes it even if the cell is guarded.
                 shp.CellsU("User.indices").FormulaForceU = """" & result & """"
@@ -238,7 +238,7 @@ Public Class NDAD_VisioDoc
                 Dim indices As String = visShp.CellsU("User.indices").ResultStr(Visio.VisUnitCodes.visNoCast)
                 Dim sep As String = visShp.CellsU("User.sep").ResultStr(Visio.VisUnitCodes.visNoCast)
 
-                Dim result As String = FormCheckedItems.GetVisbilityList("NetDoc AD", names, values, indices, sep, ";", Me._visApp)
+                Dim result As String = FormCheckedItems.GetVisibilityList("NetDoc AD", names, values, indices, sep, ";", Me._visApp)
                 visShp.CellsU("User.indices").FormulaForceU = """" & result & """"
             End If
         Catch ex As Exception

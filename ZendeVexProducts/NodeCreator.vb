@@ -6,7 +6,7 @@ Public Class NodeCreator
     ''' <summary>
     ''' Only a count above 25 prompts; exactly 25 proceeds without asking.
     ''' </summary>
-    Private Const NotificationThreshhold As Short = 25
+    Private Const NotificationThreshold As Short = 25
     ''' <summary>
     ''' The count is inserted with String.Replace on "{0}", not String.Format.
     ''' </summary>
@@ -135,7 +135,7 @@ Public Class NodeCreator
     ''' reads their properties only if the user agrees. An uncached domain may open a login
     ''' prompt. Returns Nothing when the entry is gone from the directory.
     ''' </summary>
-    Public Shared Function GetNdadNodeWithImmediateChildren2(ByVal domainName As String, ByVal adPath As String, ByVal getProperties As Boolean) As NdadNode
+    Public Shared Function GetNdadNodeWithConfirmedChildren(ByVal domainName As String, ByVal adPath As String, ByVal getProperties As Boolean) As NdadNode
 
         Dim rde As NdadDirectoryEntry = m_getRootDir(domainName)
         If rde Is Nothing Then Return Nothing
@@ -154,7 +154,7 @@ Public Class NodeCreator
 
         'Get child nodes
         theNodePacket = New NodePacket(theNode, newDe)
-        m_getChildNodes2(theNodePacket, nodeColl)
+        m_getChildPackets(theNodePacket, nodeColl)
 
         'Get count
         entryCount = theNode.Children.Count
@@ -183,14 +183,14 @@ Public Class NodeCreator
     ''' Groups list their members and other entries their children of the shown classes. The
     ''' packets are appended to npCollection, and the node's children are replaced.
     ''' </summary>
-    Private Shared Sub m_getChildNodes2(ByRef npTopNode As NodePacket, ByRef npCollection As ArrayList)
+    Private Shared Sub m_getChildPackets(ByRef npTopNode As NodePacket, ByRef npCollection As ArrayList)
         Dim domainName As String = npTopNode.Node.DomainName
         Dim npChildren As ArrayList
 
         If m_isGroup(npTopNode.Entry) Then
-            npChildren = m_getChildNodes_Group2(npTopNode)
+            npChildren = m_getChildPackets_Group(npTopNode)
         Else
-            npChildren = m_getChildNodes_Normal2(npTopNode)
+            npChildren = m_getChildPackets_Normal(npTopNode)
         End If
 
         npCollection.AddRange(npChildren)
@@ -339,7 +339,7 @@ Public Class NodeCreator
     ''' Same member walk as m_getChildNodes_Group, but nodes are built without properties and
     ''' returned as packets for a later property pass.
     ''' </summary>
-    Private Shared Function m_getChildNodes_Group2(ByRef npTopNode As NodePacket) As ArrayList
+    Private Shared Function m_getChildPackets_Group(ByRef npTopNode As NodePacket) As ArrayList
         Dim npColl As New ArrayList
         Dim de As DirectoryEntry = npTopNode.Entry
         Dim domainName As String = npTopNode.Node.DomainName
@@ -383,7 +383,7 @@ Public Class NodeCreator
         Return ndns
     End Function
 
-    Private Shared Function m_getChildNodes_Normal2(ByRef npTopNode As NodePacket) As ArrayList
+    Private Shared Function m_getChildPackets_Normal(ByRef npTopNode As NodePacket) As ArrayList
         Dim npColl As New ArrayList
         Dim domainName As String = npTopNode.Node.DomainName
         Dim deChild As DirectoryEntry
@@ -466,7 +466,7 @@ Public Class NodeCreator
 
     Private Shared Function m_proceedWithManyNodesUI(ByVal nodeCount As Integer) As Boolean
         Dim proceed As Boolean = True
-        If nodeCount > NotificationThreshhold Then
+        If nodeCount > NotificationThreshold Then
             Dim msg As String = Res_AddManyNodesWarning
             msg = msg.Replace("{0}", nodeCount.ToString)
             ' Only an explicit No cancels; the call blocks until the user answers.

@@ -238,17 +238,17 @@ Public Class UtilsDomain
             ' the current Windows credentials, not the supplied ones.
             directoryEntryRoot.Path = "LDAP://" & srvName & "/RootDSE"
 
-            Dim directoryEntry1 As New DirectoryEntry()
-            directoryEntry1.Path = "LDAP://" + srvName + "/" + directoryEntryRoot.Properties("defaultNamingContext").Value
+            Dim directoryEntryDomain As New DirectoryEntry()
+            directoryEntryDomain.Path = "LDAP://" + srvName + "/" + directoryEntryRoot.Properties("defaultNamingContext").Value
 
-            directoryEntry1.Username = domainName & "\" & userName
-            directoryEntry1.Password = password
+            directoryEntryDomain.Username = domainName & "\" & userName
+            directoryEntryDomain.Password = password
 
-            directoryEntry1.AuthenticationType = AuthenticationTypes.Secure Or AuthenticationTypes.Delegation
+            directoryEntryDomain.AuthenticationType = AuthenticationTypes.Secure Or AuthenticationTypes.Delegation
 
             ' DirectoryEntry binds lazily, so a wrong password shows up on first use of the
             ' returned entry, not here.
-            Return New NdadDirectoryEntry(domainName, directoryEntry1)
+            Return New NdadDirectoryEntry(domainName, directoryEntryDomain)
         Catch ex As Exception
             ' Any failure, including an unreachable RootDSE, returns Nothing. Callers must test
             ' for it.

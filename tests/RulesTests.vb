@@ -94,12 +94,12 @@ Public Class RulesTests
                 FindControl(Of ListView)(dlg, "uxLstView").Items(0).Checked = False
                 FindControl(Of Button)(dlg, "uxCmdOk").PerformClick()
             End Sub,
-            Sub() result = FormCheckedItems.GetVisbilityList("NetDoc AD", "a/;/b/;/c", "1/;/2", "0;2", "/;/", ";", visApp))
+            Sub() result = FormCheckedItems.GetVisibilityList("NetDoc AD", "a/;/b/;/c", "1/;/2", "0;2", "/;/", ";", visApp))
         Assert.Equal(New String() {"a=1+", "b=2-", "c=+"}, shown.ToArray())
         Assert.Equal("2", result)
 
         Answer(Of FormCheckedItems)(Sub(dlg) FindControl(Of Button)(dlg, "uxCmdCancel").PerformClick(),
-                                    Sub() result = FormCheckedItems.GetVisbilityList("NetDoc AD", "a/;/b", "", "1", "/;/", ";", visApp))
+                                    Sub() result = FormCheckedItems.GetVisibilityList("NetDoc AD", "a/;/b", "", "1", "/;/", ";", visApp))
         Assert.Equal("1", result)
     End Sub
 End Class
