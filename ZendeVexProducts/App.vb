@@ -11,7 +11,7 @@ Imports System.Windows.Forms
 ''' Links Visio application events to the open solution documents. Instances are made only through
 ''' GetNDADApplication, which returns Nothing when the add-in cannot run.
 ''' </summary>
-Public Class [App]
+Public Class App
     ' :: Public Events
     Public Event SolutionAppNotNeeded As SolutionAppNotNeededHandler
 
@@ -180,7 +180,7 @@ Public Class [App]
             Dim conn As Vis.Connect
             ' Every connection of the event is examined: one paste or glue can add several.
             For Each conn In Connects
-                If [_connectionOfInterest](conn) Then
+                If _connectionOfInterest(conn) Then
                     _solDocs(conn.Document).ConnectionAdded(conn)
                 End If
             Next
@@ -194,7 +194,7 @@ Public Class [App]
         Try
             Dim conn As Vis.Connect
             For Each conn In Connects
-                If [_connectionOfInterest](conn) Then
+                If _connectionOfInterest(conn) Then
                     _solDocs(conn.Document).ConnectionDeleted(conn)
                 End If
             Next

@@ -51,7 +51,7 @@ Public Class CalloutShape
         ' coincident with the target shape.
 
         Dim calloutBottom, calloutLeft, calloutRight, calloutTop As Double
-        Dim coord As Short = Convert.ToInt16(4)
+        Dim coord As Short = 4
         Dim targetBottom, targetLeft, targetRight, targetTop As Double
 
         Call visShpTarget.BoundingBox(coord, targetLeft, targetBottom, targetRight, targetTop)

@@ -136,7 +136,7 @@ Public Class ExplorerForm
             If ndadNode Is Nothing Then Exit Sub
 
             'populate the treeview control with the first node...
-            Dim adn As TreeNodeAd = uxTreeViewAd.AddRootNode(ndadNode.DisplayName, ndadNode.DomainName, ndadNode.SchemaClassName, ndadNode.HasChildren, ndadNode.AdPath)
+            uxTreeViewAd.AddRootNode(ndadNode.DisplayName, ndadNode.DomainName, ndadNode.SchemaClassName, ndadNode.HasChildren, ndadNode.AdPath)
 
         Catch ex As Exception
             LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name(), ex.Source)

@@ -87,7 +87,7 @@ Public Class LoginControl
 		Me.uxOK.Left = 4
 		' Splits the width between the two buttons with 4 px margins. Example: a width of 216
 		' gives (216 - 12) / 2 = 102, so Cancel spans 110 to 212.
-		Me.uxOK.Width = CType(CType(Me.Width - 12, Double) / 2, Integer)
+		Me.uxOK.Width = CType((Me.Width - 12) / 2, Integer)
 		Me.uxOK.Top = Me.uxTxtPass.Top + Me.uxTxtPass.Height + 12
 
 		'//Resize Cancel
@@ -154,11 +154,10 @@ Public Class LoginControl
 			Dim childControl As Control
 
 			For Each childControl In Me.Controls
-				Dim tempControl As Control = childControl
 				' The labels share TabIndex 1 with the user box but have TabStop off, so they are
 				' skipped.
 				If (childControl.TabStop = True) AndAlso (childControl.TabIndex = nextTabIndex) Then
-					nextControl = CType(tempControl, Control)
+					nextControl = childControl
 					Exit For
 				End If
 			Next childControl

@@ -341,7 +341,7 @@ Public Class NDAD_Doc
         nodeVisMaster = ndNode.GetVisioMaster(Me._visDoc)
 
         ' The Visio master is the drag data. Only the Copy effect is offered.
-        Dim dragDropStatus As System.Windows.Forms.DragDropEffects = Me._tree.DoDragDrop(nodeVisMaster, System.Windows.Forms.DragDropEffects.Copy)
+        Me._tree.DoDragDrop(nodeVisMaster, System.Windows.Forms.DragDropEffects.Copy)
 
 
     End Sub

@@ -58,7 +58,6 @@ Public Class NDAD_Shape
             '   Remove them from the node...
 
             'Get shapes with children
-            Dim arrChildShapes As New ArrayList
             Dim visShp As Visio.Shape
             Dim ndadShp As NDAD_Shape
             ' Children that already have shapes are pruned by AD path, so ExpandTree only adds the

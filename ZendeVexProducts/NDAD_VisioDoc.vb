@@ -179,7 +179,6 @@ Public Class NDAD_VisioDoc
         Try
             Dim visSel As Visio.Selection
             Dim visSelShp As Visio.Shape
-            Dim visSelCur As Visio.Selection
             Dim visSelResult As Visio.Selection
             Dim arsels As New ArrayList
             Dim ndadShp As NDAD_Shape

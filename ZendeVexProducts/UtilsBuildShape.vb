@@ -22,16 +22,14 @@ Public Class UtilsBuildShape
 
     Public Shared Sub NewMasterSetup(ByVal mst As Visio.Master)
         Dim shp As Visio.Shape
-        Dim msters As Visio.Masters
         Dim aMaster As Visio.Master
 
         Try
             ' Defers recalculation during the many formula writes. Finally restores it even after
             ' an error.
-            CType(mst.Application, Visio.Application).DeferRecalc = 1
+            mst.Application.DeferRecalc = 1
             aMaster = mst.Open
 
-            msters = mst.Document.Masters
             ' Edits go to the copy opened from the master and are committed by aMaster.Close.
             shp = aMaster.Shapes.Item(1) ' create a template shape for our new master
 
@@ -70,7 +68,7 @@ Public Class UtilsBuildShape
         Catch ex As Exception
             LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name, Nothing)
         Finally
-            CType(mst.Application, Visio.Application).DeferRecalc = 0
+            mst.Application.DeferRecalc = 0
         End Try
     End Sub
 

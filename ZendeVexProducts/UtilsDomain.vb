@@ -111,7 +111,7 @@ Public Class UtilsDomain
         Try
             ' DS_FORCE_REDISCOVERY skips any cached DC and locates one afresh. A ComputerName of
             ' Nothing runs the lookup from the local computer.
-            Dim stat As Integer = DsGetDcName(Nothing, domain, IntPtr.Zero, Nothing, DS_FORCE_REDISCOVERY, dcInfoPtr)
+            DsGetDcName(Nothing, domain, IntPtr.Zero, Nothing, DS_FORCE_REDISCOVERY, dcInfoPtr)
 
             ' The strings are copied into managed memory here, before Finally releases the native
             ' buffer they were read from.

@@ -97,7 +97,7 @@ Public Class UtilsVisio
         ' existence is checked first.
         If Not shapeDocSheet.CellExists("User.ClassDocument", VisExistsFlags.visExistsAnywhere) = 0 Then
             ' The marker must match exactly; any other value, or no cell at all, returns False.
-            If CType(shapeDocSheet.Cells("User.ClassDocument"), Visio.Cell).ResultStr(VisUnitCodes.visNoCast) = "ZendeVex.Products.NetDocAD" Then
+            If shapeDocSheet.Cells("User.ClassDocument").ResultStr(VisUnitCodes.visNoCast) = "ZendeVex.Products.NetDocAD" Then
                 Return True
             End If
         End If
