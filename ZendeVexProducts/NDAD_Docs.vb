@@ -46,10 +46,10 @@ Public Class NDAD_Docs
         InnerList.Add(solDoc)
     End Sub
     Public Sub Dispose()
-        Dim visDoc As NDAD_Doc
-        For Each visDoc In InnerList
-            visDoc.Dispose()
-            visDoc = Nothing
+        Dim solDoc As NDAD_Doc
+        For Each solDoc In InnerList
+            solDoc.Dispose()
+            solDoc = Nothing
         Next
         _visDocs = Nothing
     End Sub
@@ -83,11 +83,11 @@ Public Class NDAD_Docs
     End Function
     Private Sub _visDocs_BeforeDocumentClose(ByVal doc As Microsoft.Office.Interop.Visio.Document) Handles _visDocs.BeforeDocumentClose
         ' Documents that are not tracked give Nothing and are ignored.
-        Dim visDoc As NDAD_Doc = Me(doc)
-        If visDoc Is Nothing Then Exit Sub
+        Dim solDoc As NDAD_Doc = Me(doc)
+        If solDoc Is Nothing Then Exit Sub
 
-        If visDoc.VisDoc Is doc Then 'See if this NetDocAdSol matches this document
-            Remove(visDoc)
+        If solDoc.VisDoc Is doc Then 'See if this NetDocAdSol matches this document
+            Remove(solDoc)
         End If
     End Sub
     Private Sub _visDocs_DocumentCreated(ByVal doc As Microsoft.Office.Interop.Visio.Document) Handles _visDocs.DocumentCreated
