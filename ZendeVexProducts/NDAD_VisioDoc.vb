@@ -687,7 +687,7 @@ Public Class NDAD_VisioDoc
 
         Try
             ' make sure no resizing until all the shapes are dropped
-            Me._visApp.DeferRecalc = -1 ' ie True
+            Me._visApp.DeferRecalc = True
 
             ' get the node to drop
             Dim nodeToDrop As NdadNode = NodeCreator.GetNdadNodeTree(Me._nodeDragging, True)
@@ -714,7 +714,7 @@ Public Class NDAD_VisioDoc
             LogFile.AddError(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name, Nothing)
         Finally
             ' Always restored, even when the drop fails or exits early.
-            Me._visApp.DeferRecalc = 0 ' ie False
+            Me._visApp.DeferRecalc = False
             Me._nodeDragging = Nothing
 
         End Try
